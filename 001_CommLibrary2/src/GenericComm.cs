@@ -39,6 +39,15 @@ namespace CommLibrary2
 
       public bool Running { get; private set; }
 
+      /// <summary>
+      /// Where discovery probes go: the setting PELRIVIO_BROADCAST (environment), by default
+      /// 255.255.255.255.
+      /// </summary>
+      public static IPAddress BroadcastAddress
+      {
+        get { return IPAddress.Parse(Environment.GetEnvironmentVariable("PELRIVIO_BROADCAST") ?? "255.255.255.255"); }
+      }
+
       public class DeviceInfo
       {
         public string mac;
@@ -101,7 +110,7 @@ namespace CommLibrary2
         // Emptied on every scan, so each device is reported again through NewDevice.
         Devices.Clear();
         RaiseStartScanning();
-        SocketTX.Connect(IPAddress.Broadcast, 65535);
+        SocketTX.Connect(BroadcastAddress, 65535);
         StartComm();
       }
 
@@ -161,7 +170,7 @@ namespace CommLibrary2
           if (Running)
           {//se siamo ancora in comunicazione
             byte[] send = new byte[0];
-            IPEndPoint epx = new IPEndPoint(IPAddress.Broadcast, 65535);
+            IPEndPoint epx = new IPEndPoint(BroadcastAddress, 65535);
             // Each device found gets one probe at its own IP, "X" for the 'A' type and "Y"
             // otherwise. These go out before broadcasts resume.
             if (Devices.Count > Indirizzati)

@@ -70,7 +70,7 @@ Public Class FMisura
         If FSignal.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' The port is stored in the profile as soon as the signal dialog returns OK, not when
             ' this form is confirmed.
-            Profilo.Measure(MeasureIndex).Item(FSignal.Signal) = FSignal.PortNumber
+            Profilo.Measure(MeasureIndex).InOutPort(FSignal.Signal) = FSignal.PortNumber
             AggiornaSegnali()
         End If
 
@@ -147,7 +147,7 @@ Public Class FMisura
 
             If ZENRATIA.SignalValid(Profilo.InstrumentType, Profilo.Measure(MeasureIndex).Type, Sig) Then
 
-                Dim Port As Integer = Profilo.Measure(MeasureIndex).Item(Sig)
+                Dim Port As Integer = Profilo.Measure(MeasureIndex).InOutPort(Sig)
 
                 ' Signals with a negative port are not listed.
                 If Port >= 0 Then

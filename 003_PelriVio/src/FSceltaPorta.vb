@@ -343,7 +343,7 @@ Public Class FSceltaPorta
     End Sub
     Private Sub Completed()
         ' Only filled by GetDeviceInfo, whose return value alone decides whether the item stays.
-        Dim ConnessioniATTIVE As New CommLibrary2.GenericComm.LanvotroNetPort.DeviceInfo
+        Dim ConnessioniATTIVE As CommLibrary2.GenericComm.LanvotroNetPort.DeviceInfo = Nothing
         ' Completed serve a rimuovere ciò che non esiste più dopo il 
         For Each ListItem In ElencoPorte.Items
             If InStr(ListItem.name, "MAC:") = 1 Then

@@ -11,6 +11,13 @@ Public Class FSetupEthernet
 
     Private WithEvents Ethernet As New CommLibrary.GenericComm.TibboPort
 
+    ''' <summary>
+    ''' MAC holds the dotted-decimal form that discovery replies carry, for example "0.36.119.1.2.3".
+    ''' </summary>
+    Private Function MacAddress() As Net.NetworkInformation.PhysicalAddress
+        Return New Net.NetworkInformation.PhysicalAddress(Array.ConvertAll(Split(MAC, "."), Function(b) CByte(b)))
+    End Function
+
     Private Sub FSetupEthernet_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 
         ' Closing does not finish until Ethernet.Running is False. This also covers Cancel, which
@@ -44,7 +51,7 @@ Public Class FSetupEthernet
 
         Cliccato = False
 
-        Ethernet.StartReadIP(MAC)
+        Ethernet.StartReadIP(MacAddress())
 
         Timer1.Interval = 100
         Timer1.Enabled = True
@@ -68,7 +75,7 @@ Public Class FSetupEthernet
             Application.DoEvents()
         End While
 
-        Ethernet.StartSetupPort(MAC, _
+        Ethernet.StartSetupPort(MacAddress(), _
                                 Me.txtIPnuovo.Text, Me.txtMaskNuova.Text, Me.txtGatewayNuovo.Text, _
                                 DeviceOwner, DeviceName)
 

@@ -343,6 +343,15 @@ namespace CommLibrary
             public string InterfaceType { get; private set; }
             public bool Running { get; private set; }
 
+            /// <summary>
+            /// Where device-server commands go: the setting PELRIVIO_BROADCAST (environment), by
+            /// default 255.255.255.255.
+            /// </summary>
+            public static IPAddress BroadcastAddress
+            {
+                get { return IPAddress.Parse(Environment.GetEnvironmentVariable("PELRIVIO_BROADCAST") ?? "255.255.255.255"); }
+            }
+
             public bool GetDeviceInfo(string MAC, ref DeviceInfo Info)
             {
                 foreach (DeviceInfo dev in Devices)
@@ -434,7 +443,7 @@ namespace CommLibrary
                 Devices.Clear();
                 RaiseStartScanning();
 
-                SocketTX_.Connect(IPAddress.Broadcast, 65535);
+                SocketTX_.Connect(BroadcastAddress, 65535);
                 SocketTX.CollegaPrimaInterfacciaDiRete();
                 Request = TipoRichiesta.List;
                 FaseElenco = FaseComm.cmdX_1di3;
@@ -989,7 +998,7 @@ namespace CommLibrary
                 }
                 try
                 {
-                    SocketTX.Send(Command, Command.Count(), new IPEndPoint(IPAddress.Broadcast, 65535));
+                    SocketTX.Send(Command, Command.Count(), new IPEndPoint(BroadcastAddress, 65535));
                     Debug.Print("Inviato " + Encoding.ASCII.GetString(Command));
                 }
                 catch (Exception) { }
