@@ -15,7 +15,7 @@ Public Class TRO1protocol
         If Porta.Substring(0, 4) = "USB:" Then
             Try
                 Comm1.ReadTimeout = 50
-                Comm1.OpenUSB(Porta.Substring(5), 115200, 8, IO.Ports.StopBits.One, IO.Ports.Parity.None)
+                Comm1.OpenUSB(Porta.Substring(4), 115200, 8, IO.Ports.StopBits.One, IO.Ports.Parity.None)
             Catch ex As Exception
                 myret = False
             End Try

@@ -443,9 +443,9 @@ Public Class ZENRATIA
     End Property
     Public ReadOnly Property Ingresso20mA(AnalogInput As Integer) As Boolean
         Get
-            ' Bit (AnalogInput - 1) of VersioneIO flags a 20 mA input, so input 1 is bit 0. For
-            ' example, VersioneIO = 37 (100101b) flags inputs 1, 3 and 6.
-            Return (Setup.VersioneIO And CLng(Math.Pow(2, AnalogInput - 1))) <> 0
+            ' Bit AnalogInput of VersioneIO flags a 20 mA input, so input 0 (load cell #1) is bit 0.
+            ' For example, VersioneIO = 37 (100101b) flags inputs 0, 2 and 5.
+            Return (Setup.VersioneIO And CLng(Math.Pow(2, AnalogInput))) <> 0
         End Get
     End Property
 
