@@ -207,6 +207,10 @@ Public Class DrariRen
             xFile.Value = Measure(PortaRs485 - 1).StopExt
             xFile.Target = "SelOpOnStart"
             xFile.Value = Measure(PortaRs485 - 1).SelOpOnStart
+            xFile.Target = "Durata"
+            xFile.Value = Measure(PortaRs485 - 1).MaxDurata
+            xFile.Target = "AcqSpeed"
+            xFile.Value = Measure(PortaRs485 - 1).AcqSpeed
             xFile.Target = "ResetPositionOnStart"
             xFile.Value = Measure(PortaRs485 - 1).QuotaInizioOnStart
             xFile.Target = "WaitZeroPosition"
@@ -272,45 +276,47 @@ Public Class DrariRen
     End Function
 
     ''' <summary>
-    ''' This always returns True. Values are read from the section already current in xFile, and
-    ''' measures go into the existing Measure array, which must hold MaxMeasure entries. TipoTRO is
-    ''' not read, so the instrument type stays the one the profile was built with.
+    ''' This always returns True. Values are read from the section already current in xFile, under
+    ''' the keys Salva writes, and measures go into the whole existing Measure array. TipoTRO is not
+    ''' read, so the instrument type stays the one the profile was built with.
     ''' </summary>
     Public Function Carica(ByVal xFile As CIniFile) As Boolean
         Dim Misura As Integer
         Dim Signal As ZENRATIA.Signals
 
-        xFile.Target = "Nome"
+        xFile.Target = "Name"
         Name = xFile.ValString
 
-        xFile.Target = "TipoSinottico"
-        Sinottico = xFile.ValInteger
-        xFile.Target = "IndirizzoRS485"
-        IndirizzoRS485 = xFile.ValInteger
-        xFile.Target = "SpeedRS485"
-        SpeedRS485 = xFile.ValInteger
+        If InstrumentType = ZENRATIA.TROType.typeZENRATIA Then
+            xFile.Target = "ServiceProtocol"
+            Sinottico = xFile.ValInteger
+            xFile.Target = "RS485address"
+            IndirizzoRS485 = xFile.ValInteger
+            xFile.Target = "RS485Baudrate"
+            SpeedRS485 = xFile.ValLong
 
-        xFile.Target = "nInputClock"
-        InputClock = xFile.ValInteger
-        xFile.Target = "nInputDato"
-        InputDato = xFile.ValInteger
-        xFile.Target = "nInputLoad"
-        InputLoad = xFile.ValInteger
-        xFile.Target = "nOutputClear"
-        OutputClear = xFile.ValInteger
+            xFile.Target = "nInputClock"
+            InputClock = xFile.ValInteger
+            xFile.Target = "nInputDato"
+            InputDato = xFile.ValInteger
+            xFile.Target = "nInputLoad"
+            InputLoad = xFile.ValInteger
+            xFile.Target = "nOutputClear"
+            OutputClear = xFile.ValInteger
+        End If
 
         ' Sections are numbered from 1 and map to Measure(Misura - 1).
-        For Misura = 1 To Me.MaxMeasure
-            xFile.chiave = "MISURA" & Misura
-            xFile.Target = "Nome"
+        For Misura = 1 To Measure.Count
+            xFile.chiave = "MEASURE" & Misura
+            xFile.Target = "Name"
             Measure(Misura - 1).Name = xFile.ValString
-            xFile.Target = "Tipo"
+            xFile.Target = "Type"
             Measure(Misura - 1).Type = xFile.ValInteger
             xFile.Target = "Durata"
             Measure(Misura - 1).MaxDurata = xFile.ValSingle
-            xFile.Target = "OpSelezionabili"
+            xFile.Target = "SelectableOp"
             Measure(Misura - 1).OperazioniSelezionabili = xFile.ValInteger
-            xFile.Target = "ConFasi"
+            xFile.Target = "OpArePhases"
             Measure(Misura - 1).ConFasi = xFile.ValBoolean
             xFile.Target = "SlaveMode"
             Measure(Misura - 1).SlaveMode = xFile.ValBoolean
@@ -320,25 +326,39 @@ Public Class DrariRen
             Measure(Misura - 1).SelOpOnStart = xFile.ValBoolean
             xFile.Target = "AcqSpeed"
             Measure(Misura - 1).AcqSpeed = xFile.ValInteger
-            xFile.Target = "QuotaInizioOnStart"
+            xFile.Target = "ResetPositionOnStart"
             Measure(Misura - 1).QuotaInizioOnStart = xFile.ValBoolean
-            xFile.Target = "AspettaQuotaZero"
+            xFile.Target = "WaitZeroPosition"
             Measure(Misura - 1).AspettaQuotaZero = xFile.ValBoolean
             xFile.Target = "ForceAutoOffset"
             Measure(Misura - 1).ForceAutoOffset = xFile.ValBoolean
             xFile.Target = "EncoderResetMode"
             Measure(Misura - 1).EncoderResetMode = xFile.ValInteger
-            xFile.Target = "TrasduttoreX"
+            xFile.Target = "TransducerX"
             Measure(Misura - 1).TrasdX = xFile.ValInteger
-            xFile.Target = "TrasduttoreY"
+            xFile.Target = "TransReverseX"
+            Measure(Misura - 1).ReverseX = xFile.ValBoolean
+            xFile.Target = "UnitAxisX"
+            Measure(Misura - 1).UnitAxisX = xFile.ValInteger
+            xFile.Target = "DecimalsAxisX"
+            Measure(Misura - 1).DecimalsAxisX = xFile.ValInteger
+            xFile.Target = "TransducerY"
             Measure(Misura - 1).TrasdY = xFile.ValInteger
-            xFile.Target = "ForzaMassima"
-            Measure(Misura - 1).ForzaMassima = xFile.ValInteger
+            xFile.Target = "TransReverseY"
+            Measure(Misura - 1).ReverseY = xFile.ValBoolean
+            xFile.Target = "UnitAxisY"
+            Measure(Misura - 1).UnitAxisY = xFile.ValInteger
+            xFile.Target = "DecimalsAxisY"
+            Measure(Misura - 1).DecimalsAxisY = xFile.ValInteger
+            xFile.Target = "AbsoluteMaxValueADC"
+            Measure(Misura - 1).ForzaMassima = xFile.ValLong
             xFile.Target = "CoeffA"
-            Measure(Misura - 1).CoeffA = xFile.ValInteger
-            xFile.Target = "PresetPositionTransducer"
+            Measure(Misura - 1).CoeffA = xFile.ValLong
+            xFile.Target = "ReverseZeroPosition"
+            Measure(Misura - 1).ReverseZeroPosition = xFile.ValLong
+            xFile.Target = "PresetValue"
             Measure(Misura - 1).PresetPositionTrasducer = xFile.ValLong
-            xFile.Target = "NomeValore"
+            xFile.Target = "NameAxisY"
             Measure(Misura - 1).NomeValore = xFile.ValString
 
             ' The filter uses the Type just read from this section, so Tipo must stay before this
@@ -503,10 +523,10 @@ Public Class RalvaVik
     End Sub
 
     ''' <summary>
-    ''' This skips the defaults of New(InstrumentType). Instrument keeps its default value, and
-    ''' every port that Clone does not write stays 0 rather than -1.
+    ''' This skips the defaults of New(InstrumentType): every value, Instrument too, comes from Source.
     ''' </summary>
     Public Sub New(ByVal Source As RalvaVik)
+        Instrument = Source.Instrument
         Clone(Source)
     End Sub
 
@@ -519,9 +539,7 @@ Public Class RalvaVik
     End Function
 
     ''' <summary>
-    ''' Only the fields listed here are copied. ReverseX, ReverseY, UnitAxisX, UnitAxisY,
-    ''' DecimalsAxisX, DecimalsAxisY, ReverseZeroPosition, umTempo, decimaliTempo and Instrument are
-    ''' left as they were. Only input slots are written, so output ports keep their previous values.
+    ''' Copies every field but Instrument, and every port as it is, into a port array of its own.
     ''' </summary>
     Public Overloads Sub Clone(ByVal Misura As RalvaVik)
         Name = Misura.Name
@@ -543,37 +561,17 @@ Public Class RalvaVik
         CoeffA = Misura.CoeffA
         NomeValore = Misura.NomeValore
         AcqSpeed = Misura.AcqSpeed
+        ReverseX = Misura.ReverseX
+        ReverseY = Misura.ReverseY
+        UnitAxisX = Misura.UnitAxisX
+        UnitAxisY = Misura.UnitAxisY
+        DecimalsAxisX = Misura.DecimalsAxisX
+        DecimalsAxisY = Misura.DecimalsAxisY
+        ReverseZeroPosition = Misura.ReverseZeroPosition
+        umTempo = Misura.umTempo
+        decimaliTempo = Misura.decimaliTempo
         ' Copio le porte ...
-        Me.InOutPort(ZENRATIA.Signals.InputPRESET) = Misura.InOutPort(ZENRATIA.Signals.InputAux1) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputBasket) = Misura.InOutPort(ZENRATIA.Signals.InputBasket) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputDIRECTION) = Misura.InOutPort(ZENRATIA.Signals.InputDIRECTION) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_A) = Misura.InOutPort(ZENRATIA.Signals.InputENABLE) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputHold) = Misura.InOutPort(ZENRATIA.Signals.InputHold) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputIDLE) = Misura.InOutPort(ZENRATIA.Signals.InputIDLE) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputIncSN) = Misura.InOutPort(ZENRATIA.Signals.InputIncSN) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputREMOTE) = Misura.InOutPort(ZENRATIA.Signals.InputPRESET) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputAux1) = Misura.InOutPort(ZENRATIA.Signals.InputREMOTE) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputReset) = Misura.InOutPort(ZENRATIA.Signals.InputReset) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_B) = Misura.InOutPort(ZENRATIA.Signals.InputSELECT_A) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_C) = Misura.InOutPort(ZENRATIA.Signals.InputSELECT_B) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_D) = Misura.InOutPort(ZENRATIA.Signals.InputSELECT_C) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputTDC) = Misura.InOutPort(ZENRATIA.Signals.InputSELECT_D) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputENABLE) = Misura.InOutPort(ZENRATIA.Signals.InputSTART) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSTART) = Misura.InOutPort(ZENRATIA.Signals.InputTDC) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputPRESET) = Misura.InOutPort(ZENRATIA.Signals.OutputAux1) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputIDLE) = Misura.InOutPort(ZENRATIA.Signals.OutputCHECK1) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputReset) = Misura.InOutPort(ZENRATIA.Signals.OutputCHECK2) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputBasket) = Misura.InOutPort(ZENRATIA.Signals.OutputCHECK3) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputDIRECTION) = Misura.InOutPort(ZENRATIA.Signals.OutputCHECK4) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_B) = Misura.InOutPort(ZENRATIA.Signals.OutputCONCTACT) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputIncSN) = Misura.InOutPort(ZENRATIA.Signals.OutputProtection) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_A) = Misura.InOutPort(ZENRATIA.Signals.OutputGO) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSTART) = Misura.InOutPort(ZENRATIA.Signals.OutputGOOD) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputHold) = Misura.InOutPort(ZENRATIA.Signals.OutputMAIN_VALVE) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputENABLE) = Misura.InOutPort(ZENRATIA.Signals.OutputREJECTED) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputTDC) = Misura.InOutPort(ZENRATIA.Signals.OutputRETRACTED) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_D) = Misura.InOutPort(ZENRATIA.Signals.OutputSETPOINT_F) + 1
-        Me.InOutPort(ZENRATIA.Signals.InputSELECT_C) = Misura.InOutPort(ZENRATIA.Signals.OutputSETPOINT_Q) + 1
+        NumeroPorta = CType(Misura.NumeroPorta.Clone(), Integer())
     End Sub
 
 End Class

@@ -36,7 +36,7 @@ Public Class FProfile
         ' The new measure goes in the slot after the last listed one. This relies on used slots
         ' being packed from slot 0, which the delete below keeps true.
         MeasureCounter = lstMisure.Items.Count
-        FMisura.Setup(Profilo, MeasureCounter)
+        FMisura.Setup(ProfileTemp, MeasureCounter)
         FMisura.ShowDialog()
         AggiornaListaMisura()
     End Sub
@@ -94,6 +94,8 @@ Public Class FProfile
             End If
         End If
         If res Then
+            ProfileTemp.Name = txtNome.Text
+            ProfileTemp.IndirizzoRS485 = Val(txtIndirizzo.Text)
             Profilo.Clone(ProfileTemp)
             Me.DialogResult = DialogResult.OK
             Me.Close()
@@ -113,15 +115,16 @@ Public Class FProfile
 
         If lstMisure.SelectedItems.Count = 0 Then Exit Sub
         idx = Val(lstMisure.SelectedItems(0).Name) - 1
-        FMisura.Setup(Profilo, idx)
+        FMisura.Setup(ProfileTemp, idx)
+        FMisura.ShowDialog()
 
         oTro = New TroConfig.CMain()
         ProfiloVB6 = New TroConfig.ProfiloTro()
-        ' The measure is edited on a TroConfig.ProfiloTro built from Profilo, then imported back
-        ' into Profilo.
-        CreaProfiloVB6(ProfiloVB6, Profilo)
+        ' The measure is edited on a TroConfig.ProfiloTro built from ProfileTemp, then imported back
+        ' into ProfileTemp.
+        CreaProfiloVB6(ProfiloVB6, ProfileTemp)
         oTro.EditMeasure(ProfiloVB6, idx, ProfiloVB6.TipoMisura(idx))
-        ImportaProfiloVB6(Profilo, ProfiloVB6)
+        ImportaProfiloVB6(ProfileTemp, ProfiloVB6)
 
         AggiornaListaMisura()
     End Sub
