@@ -78,9 +78,9 @@ Public Class ProfileTests
     End Sub
 
     ''' <summary>
-    ''' Answers the dialogs that FProfile opens while the test drives it.
+    ''' Answers the dialogs that the forms open while a test drives them.
     ''' </summary>
-    Private Shared Function Rispondi(Azione As Action) As Timer
+    Friend Shared Function Rispondi(Azione As Action) As Timer
         Dim T As New Timer With {.Interval = 200}
         AddHandler T.Tick, Sub() Azione()
         T.Start()
