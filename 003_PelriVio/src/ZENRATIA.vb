@@ -885,6 +885,7 @@ Public Class ZENRATIA
                         If Setup.Misura(i).MaxPuntiBordo <> 15 Then
                             Setup.NumeroMisure = 0
                             Valido = False
+                            Exit For
                         End If
                         ' Transducers.Time is 6, but Taratura holds only indexes 0 to 5. So Time
                         ' must be handled before Taratura is indexed, and it gets a fixed gain of
