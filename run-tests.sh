@@ -4,7 +4,7 @@
 set -u
 cd "$(dirname "$0")"
 dotnet build PelriVio.slnx -nologo -v q || exit 1
-export PELRIVIO_BROADCAST=127.0.0.1 FTD2XX_DEVICES="MR4001=127.0.0.1:1001;XX0001=127.0.0.1:1001" MONO_IOMAP=all
+export PELRIVIO_BROADCAST=127.0.0.1 FTD2XX_DEVICES="MR4001=127.0.0.1:1001;MR6001=127.0.0.1:1001;XX0001=127.0.0.1:1001" MONO_IOMAP=all
 export INSTRUMENT_FLASH_DUMP=$(mktemp)
 mono stubs/Instrument/bin/Debug/net48/Instrument.exe > instrument.log 2>&1 &
 stand=$!

@@ -6,7 +6,7 @@ set -u
 cd "$(dirname "$0")"
 dotnet build PelriVio.slnx -nologo -v q || exit 1
 export PELRIVIO_BROADCAST=127.0.0.1 MONO_IOMAP=all
-export FTD2XX_DEVICES=${FTD2XX_DEVICES:-"MR4001=127.0.0.1:1001;XX0001=127.0.0.1:1001"}
+export FTD2XX_DEVICES=${FTD2XX_DEVICES:-"MR4001=127.0.0.1:1001;MR6001=127.0.0.1:1001;XX0001=127.0.0.1:1001"}
 mono stubs/Instrument/bin/Debug/net48/Instrument.exe > instrument.log 2>&1 &
 stand=$!
 trap 'kill $stand 2>/dev/null' EXIT

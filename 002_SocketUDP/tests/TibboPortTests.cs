@@ -1,18 +1,25 @@
 using System;
+using System.Diagnostics;
+using System.Linq;
+using System.Net;
 using System.Net.NetworkInformation;
+using System.Net.Sockets;
 using System.Threading;
+using CallaNo.Comm;
 using CommLibrary;
 using Xunit;
 
 namespace CommLibrary.Tests
 {
     /// <summary>
-    /// Device-server set-up against the stand-in, with PELRIVIO_BROADCAST at 127.0.0.1.
+    /// Device-server set-up against the stand-in (PELRIVIO_BROADCAST at 127.0.0.1), and the
+    /// sockets it rests on.
     /// </summary>
     public class TibboPortTests
     {
-        [Fact]
-        public void ReadIPReportsTheDeviceSettings()
+        private static readonly PhysicalAddress Tro2 = new PhysicalAddress(new byte[] { 0, 36, 119, 16, 32, 49 });
+
+        private static string[] ReadSettings()
         {
             var port = new GenericComm.TibboPort();
             string ip = null, mask = null, gateway = null;
@@ -21,11 +28,75 @@ namespace CommLibrary.Tests
             port.NewSubnetMask += (s, e) => mask = e.SubnetMask;
             port.NewGatewayIP += (s, e) => gateway = e.GatewayIP;
             port.Completed += (s, e) => done.Set();
-            port.StartReadIP(new PhysicalAddress(new byte[] { 0, 36, 119, 16, 32, 49 }));
+            port.StartReadIP(Tro2);
             Assert.True(done.Wait(20000));
-            Assert.Equal("127.0.0.1", ip);
-            Assert.Equal("255.0.0.0", mask);
-            Assert.Equal("127.0.0.254", gateway);
+            return new[] { ip, mask, gateway };
+        }
+
+        private static void Setup(string ip, string mask, string gateway)
+        {
+            var port = new GenericComm.TibboPort();
+            var done = new ManualResetEventSlim();
+            port.Completed += (s, e) => done.Set();
+            port.StartSetupPort(Tro2, ip, mask, gateway, "Z.Q.K.", "TRO2");
+            Assert.True(done.Wait(30000));
+        }
+
+        [Fact]
+        public void SettingsAreReadWrittenAndReadAgain()
+        {
+            Assert.Equal(new[] { "127.0.0.1", "255.0.0.0", "127.0.0.254" }, ReadSettings());
+            try
+            {
+                Setup("127.0.0.1", "255.255.0.0", "127.0.0.253");
+                Assert.Equal(new[] { "127.0.0.1", "255.255.0.0", "127.0.0.253" }, ReadSettings());
+            }
+            finally
+            {
+                Setup("127.0.0.1", "255.0.0.0", "127.0.0.254");
+            }
+        }
+
+        [Fact]
+        public void StoppedReadOfAnAbsentDeviceCompletesAfterTheWait()
+        {
+            var port = new GenericComm.TibboPort();
+            var done = new ManualResetEventSlim();
+            bool answered = false;
+            port.NewIP += (s, e) => answered = true;
+            port.Completed += (s, e) => done.Set();
+            var watch = Stopwatch.StartNew();
+            port.StartReadIP(new PhysicalAddress(new byte[] { 9, 9, 9, 9, 9, 9 }));
+            port.StopList();
+            Assert.True(done.Wait(10000));
+            Assert.True(watch.ElapsedMilliseconds >= 3000);
+            Assert.False(answered);
+            Assert.False(port.Running);
+        }
+
+        [Fact]
+        public void BroadcastUsesUpIPv4InterfacesOtherThanLoopback()
+        {
+            foreach (var nic in NetworkInterface.GetAllNetworkInterfaces())
+                foreach (var address in nic.GetIPProperties().UnicastAddresses)
+                {
+                    bool usable = nic.OperationalStatus == OperationalStatus.Up && nic.NetworkInterfaceType != NetworkInterfaceType.Loopback
+                                  && address.Address.AddressFamily == AddressFamily.InterNetwork;
+                    Assert.Equal(usable && nic.SupportsMulticast, ClientUdpBroadcast.TestBroadcast(nic, address));
+                }
+            Assert.True(new ClientUdpBroadcast().CollegaPrimaInterfacciaDiRete());
+        }
+
+        [Fact]
+        public void ReadsTimeOutWhenNothingAnswers()
+        {
+            var socket = new SocketUDP.SocketUDP { ReadTimeout = 300 };
+            socket.Connect(IPAddress.Loopback, 1009);
+            socket.Send(new byte[] { 0 }, 1);
+            var watch = Stopwatch.StartNew();
+            Assert.Throws<TimeoutException>(() => socket.ReadByte());
+            Assert.InRange(watch.ElapsedMilliseconds, 300, 2000);
+            Assert.Throws<TimeoutException>(() => socket.ReadBytes(new byte[4], 4));
         }
     }
 }
