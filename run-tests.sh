@@ -14,7 +14,7 @@ runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')x
 xvfb-run -a mono "$runner" \
   001_CommLibrary2/tests/bin/Debug/net48/CommLibrary2.Tests.dll \
   002_SocketUDP/tests/bin/Debug/net48/CommLibrary.Tests.dll \
-  003_PelriVio/tests/bin/Debug/net48/PelriVio.Tests.dll -xml test-results.xml
+  003_PelriVio/tests/bin/Debug/net48/PelriVio.Tests.dll -parallel none -xml test-results.xml
 status=$?
 count() { grep -o "<assembly [^>]* $1=\"[0-9]*\"" test-results.xml | grep -o "$1=\"[0-9]*" | grep -o '[0-9]*$' | awk '{s+=$1} END {print s+0}'; }
 passed=$(count passed)

@@ -79,7 +79,7 @@ namespace CommLibrary2.Tests
 
                 // A device that no longer answers is gone after the next scan.
                 replies = new[] { replies[2] };
-                Assert.Empty(Scan(port).Where(d => d.Device != "NEW"));
+                Assert.DoesNotContain(Scan(port), d => d.Device != "NEW");
                 GenericComm.LanvotroNetPort.DeviceInfo info = null;
                 Assert.False(port.GetDeviceInfo("1.2.3.4.5.6", ref info));
                 Assert.True(port.GetDeviceInfo("1.2.3.4.5.8", ref info));
