@@ -28,11 +28,7 @@ Public Class DiagnosiTests
 
     <Fact>
     Public Sub NothingAnsweringClosesTheDiagnosis()
-        Dim T = ProfileTests.Rispondi(Sub()
-                                          For Each Aperta As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              If Aperta.Modal Then Aperta.DialogResult = DialogResult.OK
-                                          Next
-                                      End Sub)
+        Dim T = ProfileTests.Rispondi(DialogResult.OK)
         Using F As New FDiagnosi With {.CommPort = "IP:127.0.0.1:1009"}
             F.Show()
             T.Stop()

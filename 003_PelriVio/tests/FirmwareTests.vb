@@ -29,11 +29,7 @@ Public Class FirmwareTests
     ''' Runs the update with every message box answered, and returns its result.
     ''' </summary>
     Private Function Aggiorna(Porta As String, File As String) As Boolean
-        Dim T = ProfileTests.Rispondi(Sub()
-                                          For Each Aperta As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              If Aperta.Modal Then Aperta.DialogResult = DialogResult.Yes
-                                          Next
-                                      End Sub)
+        Dim T = ProfileTests.Rispondi(DialogResult.Yes)
         Try
             Return Updater.ScriviFirmwareCPU(Porta, File)
         Finally

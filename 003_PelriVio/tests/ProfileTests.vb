@@ -80,9 +80,14 @@ Public Class ProfileTests
     ''' <summary>
     ''' Answers the dialogs that the forms open while a test drives them.
     ''' </summary>
-    Friend Shared Function Rispondi(Azione As Action) As Timer
+    Friend Shared Function Rispondi(Risultato As DialogResult, Optional Prima As Action = Nothing) As Timer
         Dim T As New Timer With {.Interval = 200}
-        AddHandler T.Tick, Sub() Azione()
+        AddHandler T.Tick, Sub()
+                               If Prima IsNot Nothing Then Prima()
+                               For Each Aperta As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If Aperta.Modal AndAlso Not TypeOf Aperta Is FMisura Then Aperta.DialogResult = Risultato
+                               Next
+                           End Sub
         T.Start()
         Return T
     End Function
@@ -93,16 +98,13 @@ Public Class ProfileTests
         Dim F As New FProfile With {.Profilo = Profilo}
         F.Show()
         Dim FMisura = PelriVio.My.MyProject.Forms.FMisura
-        Dim T = Rispondi(Sub()
-                             If FMisura.Visible Then
-                                 FMisura.txtNomeMisura.Text = "Riveting"
-                                 FMisura.lstTipoMisura.SelectedIndex = MeasureType.PEAKTOPEAK
-                                 FMisura.cmdOK.PerformClick()
-                             End If
-                             For Each Aperta As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                 If Aperta.Modal AndAlso Not TypeOf Aperta Is FMisura Then Aperta.DialogResult = DialogResult.Yes
-                             Next
-                         End Sub)
+        Dim T = Rispondi(DialogResult.Yes, Sub()
+                                               If FMisura.Visible Then
+                                                   FMisura.txtNomeMisura.Text = "Riveting"
+                                                   FMisura.lstTipoMisura.SelectedIndex = MeasureType.PEAKTOPEAK
+                                                   FMisura.cmdOK.PerformClick()
+                                               End If
+                                           End Sub)
         Try
             F.TabControl1.SelectTab("MeasuresSetup")
             F.btnAddMisura.PerformClick()
