@@ -351,9 +351,9 @@ Public Class DrariRen
             xFile.Target = "DecimalsAxisY"
             Measure(Misura - 1).DecimalsAxisY = xFile.ValInteger
             xFile.Target = "AbsoluteMaxValueADC"
-            Measure(Misura - 1).ForzaMassima = xFile.ValLong
+            Measure(Misura - 1).ForzaMassima = xFile.ValInteger
             xFile.Target = "CoeffA"
-            Measure(Misura - 1).CoeffA = xFile.ValLong
+            Measure(Misura - 1).CoeffA = xFile.ValInteger
             xFile.Target = "ReverseZeroPosition"
             Measure(Misura - 1).ReverseZeroPosition = xFile.ValLong
             xFile.Target = "PresetValue"

@@ -3,8 +3,8 @@ Public Class FProfile
     Private ProfileTemp As DrariRen
 
     Private Sub FProfile_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' ProfileTemp is the working copy that the list shows and that deletes change. It is
-        ' passed to Profilo.Clone only when OK passes its checks.
+        ' ProfileTemp is the working copy that the list shows and that add, modify and delete
+        ' change. It is passed to Profilo.Clone only when OK passes its checks.
         ProfileTemp = New DrariRen(Profilo)
 
         txtNome.Text = Profilo.Name
