@@ -8,7 +8,7 @@ Public Class FSceltaPorta
     Public ColumnName As String = "Name"
     Public ColumnPort As String = "Port"
     Public ColumnInfo As String = "Info"
-    Private WithEvents Ethernet As New CommLibrary2.GenericComm.LanvotroNetPort
+    Friend WithEvents Ethernet As New CommLibrary2.GenericComm.LanvotroNetPort
 
 
     Private Sub FSceltaPorta_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

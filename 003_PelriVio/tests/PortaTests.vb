@@ -53,27 +53,39 @@ Public Class PortaTests
         End Using
     End Sub
 
-    Private Shared Function Leggi(Mac As String) As FSetupEthernet
-        Dim F As New FSetupEthernet With {.MAC = Mac, .DeviceName = "TRO2"}
-        F.Show()
-        Attendi(Function() F.txtGatewayNuovo.Text <> "")
-        Return F
+    ''' <summary>
+    ''' Ethernet setup... from the main window on TRO 2's device server: picks it in the scan, reads
+    ''' its settings and sends them with the new gateway. Returns the scan's name for it and the
+    ''' IP, mask and gateway read.
+    ''' </summary>
+    Private Shared Function ImpostaGateway(Gateway As String) As String()
+        Dim Scelta = PelriVio.My.MyProject.Forms.FSceltaPorta, Setup = PelriVio.My.MyProject.Forms.FSetupEthernet
+        Dim Letti As String() = Nothing, Tempo = Diagnostics.Stopwatch.StartNew()
+        Dim T = ProfileTests.Rispondi(DialogResult.None, Sub()
+                                                             If Scelta.Visible AndAlso Scelta.ElencoPorte.Items.ContainsKey("MAC:0.36.119.16.32.49") Then
+                                                                 Letti = {Scelta.ElencoPorte.Items("MAC:0.36.119.16.32.49").Text}
+                                                                 Scelta.txtPort.Text = "MAC:0.36.119.16.32.49"
+                                                                 Scelta.cmdOK.PerformClick()
+                                                             ElseIf Setup.Visible AndAlso Setup.txtGatewayNuovo.Text <> "" AndAlso Letti.Length = 1 Then
+                                                                 Letti = {Letti(0), Setup.txtIPoriginale.Text, Setup.txtMaskNuova.Text, Setup.txtGatewayNuovo.Text}
+                                                                 Setup.txtGatewayNuovo.Text = Gateway
+                                                                 Setup.cmdOK.PerformClick()
+                                                             ElseIf Tempo.ElapsedMilliseconds > 15000 Then
+                                                                 If Scelta.Visible Then Scelta.cmdCancel.PerformClick() Else Setup.cmdCancel.PerformClick()
+                                                             End If
+                                                         End Sub)
+        Using F As New FMain
+            F.Show()
+            F.cmdEthernet.PerformClick()
+        End Using
+        T.Stop()
+        Return Letti
     End Function
 
     <Fact>
     Public Sub DeviceServerSettingsAreReadChangedAndReadAgain()
-        Dim F = Leggi("0.36.119.16.32.49")
-        Assert.Equal({"127.0.0.1", "255.0.0.0", "127.0.0.254"}, {F.txtIPoriginale.Text, F.txtMaskNuova.Text, F.txtGatewayNuovo.Text})
-        F.txtMaskNuova.Text = "255.255.255.0"
-        F.cmdOK.PerformClick()
-        Attendi(Function() F.IsDisposed)
-        F = Leggi("0.36.119.16.32.49")
-        Try
-            Assert.Equal({"127.0.0.1", "255.255.255.0", "127.0.0.254"}, {F.txtIPoriginale.Text, F.txtMaskNuova.Text, F.txtGatewayNuovo.Text})
-        Finally
-            F.txtMaskNuova.Text = "255.0.0.0"
-            F.cmdOK.PerformClick()
-        End Try
+        Assert.Equal({"TRO 2", "127.0.0.1", "255.0.0.0", "127.0.0.254"}, ImpostaGateway("127.0.0.253"))
+        Assert.Equal({"TRO 2", "127.0.0.1", "255.0.0.0", "127.0.0.253"}, ImpostaGateway("127.0.0.254"))
     End Sub
 
 End Class
