@@ -77,7 +77,7 @@ Public Class FMain
         If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
             lblFirmware.Text = "Updating on " & Porta & "..."
             lblFirmware.Refresh()
-            Updater.ScriviFirmwareCPU(Porta, OpenFileDialog1.FileName)
+            If Not Updater.ScriviFirmwareCPU(Porta, OpenFileDialog1.FileName) Then Updater_EndTransfer(False)
         End If
     End Sub
 
