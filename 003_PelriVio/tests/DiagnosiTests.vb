@@ -133,6 +133,7 @@ Public Class DiagnosiTests
                     Socket.Send(Dati.ToArray(), Dati.Count, Da)
                 Loop
             Catch ex As SocketException
+            Catch ex As ObjectDisposedException
             End Try
         End Sub
 

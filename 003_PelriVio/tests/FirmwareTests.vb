@@ -108,6 +108,7 @@ Public Class FirmwareTests
                                                           Programmatore.Send(Risposta, Risposta.Length, Da)
                                                       Loop
                                                   Catch ex As SocketException
+                                                  Catch ex As ObjectDisposedException
                                                   End Try
                                               End Sub) With {.IsBackground = True}
         Risponde.Start()
