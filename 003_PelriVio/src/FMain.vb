@@ -41,8 +41,8 @@ Public Class FMain
         FSceltaPorta.Porta = ""
         If FSceltaPorta.ShowDialog() = DialogResult.OK AndAlso Mid(FSceltaPorta.PortaScelta, 1, 4) = "MAC:" Then
             FSetupEthernet.MAC = Mid(FSceltaPorta.PortaScelta, 5)
-            Dim Info As CommLibrary2.GenericComm.LanvotroNetPort.DeviceInfo = Nothing
-            FSetupEthernet.DeviceName = If(FSceltaPorta.Ethernet.GetDeviceInfo(FSetupEthernet.MAC, Info), Info.Device, "")
+            Dim Riga = FSceltaPorta.ElencoPorte.Items(FSceltaPorta.PortaScelta)
+            FSetupEthernet.DeviceName = If(Riga Is Nothing, "", Riga.Tag.Device)
             FSetupEthernet.ShowDialog()
         End If
     End Sub

@@ -8,7 +8,7 @@ Public Class FSceltaPorta
     Public ColumnName As String = "Name"
     Public ColumnPort As String = "Port"
     Public ColumnInfo As String = "Info"
-    Friend WithEvents Ethernet As New CommLibrary2.GenericComm.LanvotroNetPort
+    Private WithEvents Ethernet As New CommLibrary2.GenericComm.LanvotroNetPort
 
 
     Private Sub FSceltaPorta_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -327,6 +327,7 @@ Public Class FSceltaPorta
 
             ' The "MAC:" key is what Completed later uses to find the item.
             Dim x = ElencoPorte.Items.Add("MAC:" & dato.mac, Testo, Icona)
+            x.Tag = dato
             If ReturnMacAddress Then
                 x.SubItems.Add("MAC:" & dato.mac)
                 x.SubItems.Add(dato.IP)
