@@ -87,6 +87,7 @@ CreaFile:
         '
 FileErrore:
         classError = 52
+        FileClose(fInput)
     End Set
     End Property
 
@@ -157,7 +158,7 @@ FileErrore:
                 Elenco(Indice) = Oggetto & ("=" + value)
             ElseIf VarType(value) = VariantType.Date Then
                 ' Dates are stored as a number; ValData reads it back with Date.FromOADate.
-                temp = CDbl(value)
+                temp = CDate(value).ToOADate()
                 Elenco(Indice) = Oggetto & "=" & Str(temp)
             Else
                 Elenco(Indice) = Oggetto & "=" & Str(value)
@@ -377,9 +378,21 @@ MaxRighe:
     ''' </summary>
     Public Sub LetPunto(ByRef X As Single, ByRef Y As Single)
         ' Points are bare "x,y" lines right after the key line, and the first call starts at
-        ' Indice+1. Existing lines there are overwritten; a line is added only past the end of the
-        ' list. Example: X 1.5, Y -2 gives "1.5,-2".
+        ' Indice+1. Point lines there are overwritten; a line is added before another key or a
+        ' header, and past the end of the list. Example: X 1.5, Y -2 gives "1.5,-2".
+        Dim cont As Integer
         If Punti = 0 Then Punti = Indice + 1
+        If Punti <= numVoci AndAlso (InStr(Elenco(Punti), "=") > 0 Or InStr(Elenco(Punti), "[") > 0) Then
+            If numVoci >= dimElenco Then
+                dimElenco += 20
+                ReDim Preserve Elenco(dimElenco)
+            End If
+            For cont = numVoci To Punti Step -1
+                Elenco(cont + 1) = Elenco(cont)
+            Next
+            numVoci += 1
+            fineGruppo += 1
+        End If
         Punti = LiberaPosto(Punti)
         Elenco(Punti) = Trim(Str(X)) & "," & Trim(Str(Y))
         Punti += 1
@@ -457,7 +470,6 @@ MaxRighe:
                         Next
 
                         FileClose(fOutput)
-                        numVoci = 0
                     End If
                     Cambiato = False
                 End If
@@ -466,6 +478,7 @@ MaxRighe:
         '
 ExitSub:
         classError = Err.Number
+        If classError <> 0 Then FileClose(fOutput)
         ' Returns False when the write failed, because Cambiato stays True. ERRORE then holds the
         ' error number, or 0 on success.
         Salva = Not Cambiato

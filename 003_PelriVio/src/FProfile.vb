@@ -12,9 +12,10 @@ Public Class FProfile
 
         If Profilo.InstrumentType <> TROType.typeZENRATIA Then
             HideTabPage(TabControl1, "Messages")
+        Else
             ' Combo index 0 is "None", so the index is the input number plus one. For example,
-            ' InputClock 3 selects "Input 3" at index 4. These combos are loaded only for types
-            ' other than typeZENRATIA.
+            ' InputClock 3 selects "Input 3" at index 4. These combos are on the Messages tab, so
+            ' they are loaded, and written back on OK, only for typeZENRATIA.
             lstInputClock.SelectedIndex = Profilo.InputClock + 1
             lstInputData.SelectedIndex = Profilo.InputDato + 1
             lstInputLoad.SelectedIndex = Profilo.InputLoad + 1
@@ -96,6 +97,11 @@ Public Class FProfile
         If res Then
             ProfileTemp.Name = txtNome.Text
             ProfileTemp.IndirizzoRS485 = Val(txtIndirizzo.Text)
+            If Profilo.InstrumentType = TROType.typeZENRATIA Then
+                ProfileTemp.InputClock = lstInputClock.SelectedIndex - 1
+                ProfileTemp.InputDato = lstInputData.SelectedIndex - 1
+                ProfileTemp.InputLoad = lstInputLoad.SelectedIndex - 1
+            End If
             Profilo.Clone(ProfileTemp)
             Me.DialogResult = DialogResult.OK
             Me.Close()

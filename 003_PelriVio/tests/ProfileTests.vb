@@ -98,9 +98,10 @@ Public Class ProfileTests
         Dim F As New FProfile With {.Profilo = Profilo}
         F.Show()
         Dim FMisura = PelriVio.My.MyProject.Forms.FMisura
+        Dim Nome = "Riveting"
         Dim T = Rispondi(DialogResult.Yes, Sub()
                                                If FMisura.Visible Then
-                                                   FMisura.txtNomeMisura.Text = "Riveting"
+                                                   FMisura.txtNomeMisura.Text = Nome
                                                    FMisura.lstTipoMisura.SelectedIndex = MeasureType.PEAKTOPEAK
                                                    FMisura.cmdOK.PerformClick()
                                                End If
@@ -113,9 +114,18 @@ Public Class ProfileTests
             F.lstMisure.Items(0).Selected = True
             F.btnDeleteMisura.PerformClick()
             Assert.Equal(New String() {"Press 2", "Riveting"}, F.lstMisure.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray())
+            Nome = "Clinching"
+            F.lstMisure.Items(0).Selected = True
+            F.btnModifyMisura.PerformClick()
+            Assert.Equal("Press 1", Profilo.Measure(0).Name)
             F.txtNome.Text = "Line 9"
+            Assert.Equal(0, F.lstInputData.SelectedIndex)
+            F.lstInputClock.SelectedIndex = 4
             F.cmdOK.PerformClick()
             Assert.Equal("Line 9", Profilo.Name)
+            Assert.Equal(3, Profilo.InputClock)
+            Assert.Equal(-1, Profilo.InputDato)
+            Assert.Equal("Clinching", Profilo.Measure(0).Name)
             Assert.Equal("Riveting", Profilo.Measure(1).Name)
             Assert.Equal(MeasureType.PEAKTOPEAK, Profilo.Measure(1).Type)
             Assert.Equal(MeasureType.NOT_USED, Profilo.Measure(2).Type)
@@ -154,6 +164,42 @@ Public Class ProfileTests
         Finally
             IO.File.Delete(File)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub IniFileKeepsItsLinesAfterSavingAndTakesPointsAndDates()
+        Dim File As String = Path.GetTempFileName()
+        IO.File.WriteAllLines(File, {"[A]", "Curve=3", "Next=x", "[B]", "Key=1"})
+        Try
+            Dim Ini As New CIniFile With {.File = File, .OpenFile = True}
+            Ini.chiave = "A"
+            Ini.Target = "Curve"
+            Ini.LetPunto(1.5, -2)
+            Ini.LetPunto(3, 4)
+            Assert.True(Ini.Salva())
+            Ini.Target = "Next"
+            Assert.Equal("x", Ini.ValString)
+            Dim Giorno = #12/15/2026 10:30:00 AM#
+            Ini.Target = "Day"
+            Ini.Value = Giorno
+            Assert.Equal(Giorno, Ini.ValData)
+            Ini.OpenFile = False
+            Assert.Equal({"[A]", "Curve=3", "1.5,-2", "3,4", "Next=x", "Day=" & Str(Giorno.ToOADate()), "[B]", "Key=1"}, IO.File.ReadAllLines(File))
+        Finally
+            IO.File.Delete(File)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HiddenTabPageComesBackToItsOwnControl()
+        Dim Primo As New TabControl, Secondo As New TabControl
+        Primo.TabPages.Add("Messages", "First")
+        Secondo.TabPages.Add("Messages", "Second")
+        Primo.HideTabPage("Messages")
+        Secondo.HideTabPage("Messages")
+        Secondo.ShowTabPage("Messages")
+        Assert.Equal("Second", Secondo.TabPages("Messages").Text)
+        Assert.Equal(0, Primo.TabPages.Count)
     End Sub
 
     <Fact>
