@@ -43,6 +43,7 @@ Public Class FDiagnosi
             Eseguito = UCTRO1.BloccaStrumento(ZENRATIA.LockReason.ReadSetup, StrumentoBloccato)
             If Not (Eseguito) Then
                 MsgBox("Blocking instruments failed.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly)
+                Me.Close()
             Else
                 If Not (StrumentoBloccato) Then
                     MsgBox("Blocking instruments not possible.", MsgBoxStyle.Information + MsgBoxStyle.OkOnly)

@@ -911,7 +911,7 @@ Public Class ZENRATIA
                     ElseIf Setup.Misura(i).Tipo = MeasureType.PEAKTOPEAK Then
                         Setup.Misura(i).OpzioniSpec = Buffer1(23)
                         Setup.Misura(i).TrasdY = Buffer1(24)
-                        If Setup.Misura(i).TrasdY = 0 Then Setup.Misura(i).TrasdY = 1
+                        If Setup.Misura(i).TrasdY = 0 Or Setup.Misura(i).TrasdY > 5 Then Setup.Misura(i).TrasdY = 1
                         ' PEAKTOPEAK and BASIC take the time unit and decimals from PC info bytes
                         ' 17 and 18, and the value name from byte 19 onward.
                         Setup.Misura(i).umTempo = CType(Buffer2(17), troUM)
@@ -924,7 +924,7 @@ Public Class ZENRATIA
                     ElseIf Setup.Misura(i).Tipo = MeasureType.BASIC Then
                         Setup.Misura(i).OpzioniSpec = Buffer1(23)
                         Setup.Misura(i).TrasdY = Buffer1(24)
-                        If Setup.Misura(i).TrasdY = 0 Then Setup.Misura(i).TrasdY = 1
+                        If Setup.Misura(i).TrasdY = 0 Or Setup.Misura(i).TrasdY > 5 Then Setup.Misura(i).TrasdY = 1
                         Setup.Misura(i).umTempo = CType(Buffer2(17), troUM)
                         Setup.Misura(i).decimaliTempo = Buffer2(18)
                         Setup.Misura(i).NomeValore = ConvBufferToString(19, Buffer2, 15)
@@ -1354,7 +1354,8 @@ Public Class ZENRATIA
                 ' chunk is also capped at the exchange buffer size less its 4 header bytes.
                 If NumByteToRead > 255 Then
                     NumByteToRead = 255
-                ElseIf NumByteToRead > (Setup.SizeBuffer - 4) Then
+                End If
+                If NumByteToRead > (Setup.SizeBuffer - 4) Then
                     NumByteToRead = Setup.SizeBuffer - 4
                 End If
                 ' The exchange buffer header carries only a 16-bit address, split into low and
@@ -1480,7 +1481,7 @@ Public Class ZENRATIA
         Return False
 
     End Function
-    Public Function ReadFlash(Addr As Long, ByteL As Integer, ByteH As Integer) As Boolean
+    Public Function ReadFlash(Addr As Long, ByRef ByteL As Integer, ByRef ByteH As Integer) As Boolean
         Dim ok As Boolean = False
         ok = ReadFlash1Byte(CUInt(Addr), ByteL)
         If ok Then
@@ -1845,7 +1846,7 @@ Public Class ZENRATIA
         ConvBufferToString = ""
         Len = Buffer(CInt(Addr))
         If Len > MaxLen Then Len = MaxLen
-        For i = 1 To Buffer(CInt(Addr))
+        For i = 1 To Len
             ConvBufferToString = ConvBufferToString & Chr(Buffer(CInt(Addr + i)))
         Next
 
@@ -1997,7 +1998,7 @@ Public Class ZENRATIA
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
-        buffTX(5) = 18
+        buffTX(5) = 1
         buffTX(6) = Dato
 
         Return InviaDati()

@@ -38,6 +38,16 @@ Public Class DiagnosiTests
     End Sub
 
     <Fact>
+    Public Sub FailedLockClosesTheDiagnosis()
+        Dim T = ProfileTests.Rispondi(DialogResult.OK)
+        Using Ponte As New StrumentoFinto With {.Scarta = 18}, F As New FDiagnosi With {.CommPort = Ponte.Porta}
+            F.Show()
+            T.Stop()
+            Assert.False(F.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub UpdateModeSwitchesThroughARestart()
         Dim Tro As New ZENRATIA
         Assert.True(Tro.ApriComunicazione("IP:127.0.0.1:1001"))
@@ -90,7 +100,14 @@ Public Class DiagnosiTests
             Next
             LeggiCon(500 + 26, &H56, Tro)
             Assert.False(LeggiCon(400 + 30 + 16, 14, Tro))
+            LeggiCon(400 + 30 + 16, 15, Tro)
+            ' A value measure whose transducer code is past the calibrated ones falls back to 1.
+            LeggiCon(500 + 24, 9, Tro)
+            Assert.True(LeggiCon(500 + 2, MeasureType.PEAKTOPEAK, Tro))
+            Assert.Equal(ZENRATIA.Transducers.Potentiometer1, Tro.CanalForY(1))
         Finally
+            LeggiCon(500 + 2, MeasureType.PRESS, Tro)
+            LeggiCon(500 + 24, 0, Tro)
             LeggiCon(3, 53, Tro)
             LeggiCon(5, 2, Tro)
             LeggiCon(500 + 26, &H56, Tro)
@@ -100,13 +117,16 @@ Public Class DiagnosiTests
 
     ''' <summary>
     ''' An instrument link on a port of its own that answers commands 1 and 12 with the given data,
-    ''' with a wrong checksum when Guasta is set.
+    ''' with a wrong checksum when Guasta is set. With Scarta set, it carries frames to the
+    ''' instrument stand-in and back instead, and drops those of that command.
     ''' </summary>
     Private Class StrumentoFinto
         Implements IDisposable
         Private ReadOnly Socket As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+        Private ReadOnly Strumento As New IPEndPoint(IPAddress.Loopback, 1001)
         Public Guasta As Boolean
         Public Info As Byte()
+        Public Scarta As Byte
 
         Public Sub New()
             Dim Risponde As New Threading.Thread(AddressOf Rispondi) With {.IsBackground = True}
@@ -120,10 +140,20 @@ Public Class DiagnosiTests
         End Property
 
         Private Sub Rispondi()
+            Dim Programma As IPEndPoint = Nothing
             Try
                 Do
                     Dim Da As IPEndPoint = Nothing
                     Dim Dati = Socket.Receive(Da).ToList()
+                    If Scarta <> 0 Then
+                        If Da.Equals(Strumento) Then
+                            Socket.Send(Dati.ToArray(), Dati.Count, Programma)
+                        ElseIf Dati.Count < 2 OrElse Dati(1) <> Scarta Then
+                            Programma = Da
+                            Socket.Send(Dati.ToArray(), Dati.Count, Strumento)
+                        End If
+                        Continue Do
+                    End If
                     If Dati.Count > 1 Then
                         Dim Risposta As Byte() = If(Dati(1) = 1, {CByte(16), CByte(25)}, Info)
                         Dati.Add(CByte(Risposta.Length + 1))
@@ -141,6 +171,19 @@ Public Class DiagnosiTests
             Socket.Close()
         End Sub
     End Class
+
+    <Fact>
+    Public Sub OneByteWriteReachesTheMemory()
+        Dim Tro As New ZENRATIA
+        Assert.True(Tro.ApriComunicazione("IP:127.0.0.1:1001"))
+        Try
+            Assert.True(Tro.WriteNVRam1Byte(3, 54))
+            Assert.False(Tro.LeggiConfigurazione(Nothing))
+        Finally
+            Tro.WriteNVRam1Byte(3, 53)
+            Tro.ChiudiComunicazione()
+        End Try
+    End Sub
 
     <Fact>
     Public Sub ReplyWithBadChecksumFails()
