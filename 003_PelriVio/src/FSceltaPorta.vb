@@ -214,6 +214,8 @@ Public Class FSceltaPorta
     End Sub
 
     Private Sub ElencoPorte_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ElencoPorte.Click
+        ' A control-click can deselect the only selected row.
+        If ElencoPorte.SelectedItems.Count = 0 Then Exit Sub
         If ReturnMacAddress Then
             ' With ReturnMacAddress the item key, prefix included, is returned. Otherwise the text
             ' of the second column is.

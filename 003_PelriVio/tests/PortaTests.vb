@@ -39,6 +39,14 @@ Public Class PortaTests
             F.Show()
             Attendi(Function() F.ElencoPorte.Items.Count >= 2)
             Assert.Equal({"MAC:0.36.119.16.32.48|TRO AUTOMATION|MAC:0.36.119.16.32.48", "MAC:0.36.119.16.32.49|TRO 2|MAC:0.36.119.16.32.49"}, Voci(F))
+            Dim Clicca = Sub() GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F.ElencoPorte, {EventArgs.Empty})
+            F.ElencoPorte.Items("MAC:0.36.119.16.32.49").Selected = True
+            Clicca()
+            Assert.Equal("MAC:0.36.119.16.32.49", F.txtPort.Text)
+            ' A control-click on the selected row leaves no row selected.
+            F.ElencoPorte.Items("MAC:0.36.119.16.32.49").Selected = False
+            Clicca()
+            Assert.Equal("MAC:0.36.119.16.32.49", F.txtPort.Text)
             F.Close()
         End Using
     End Sub
