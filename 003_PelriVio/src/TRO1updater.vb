@@ -355,7 +355,8 @@ Public Class TRO1updater
         ' start of the file. A version of 0 means no reply.
         If Versione > 0 Then
 
-            'apro il file
+            'apro il file, chiuso prima se un aggiornamento interrotto lo ha lasciato aperto
+            FileClose(1)
             FileOpen(1, NomeFile, OpenMode.Input)
 
             'prendo la prima linea
@@ -454,11 +455,14 @@ Public Class TRO1updater
                             Exit Do
                         Else
                             'scrivo per sicurezza due linee dopo
-                            Indirizzo += 2
+                            ' The padding goes two addresses past the last word written, which in
+                            ' the second pass need not be the last line read.
+                            Indirizzo = IndirizzoInit + (((IndiceWord - 1) And ((TEraseSize / 2) - 1)) * 2) + 2
                             ' TrovatoI = -1 marks a padding word, since InStr never returns a
                             ' negative value. Each time round, one 0xFF, 0xFF word is added two
                             ' addresses on, which fills the buffer until IndiceWord wraps to 0.
                             TrovatoI = -1
+                            DaPassare = True
                         End If
                     Else
                         'leggo la linea se non ho finito
@@ -467,6 +471,8 @@ Public Class TRO1updater
                         Line = Decodifica(Line)
 
                         TrovatoI = InStr(1, Line, ":")
+                        ' A blank line, or one without an address, is skipped.
+                        If TrovatoI = 0 Then Continue Do
 
                         'spezzo la linea dei due punti
                         Indirizzo = Val(Mid(Line, 1, TrovatoI - 1))
@@ -540,8 +546,10 @@ Public Class TRO1updater
                             End If
                         End If
 
-                        If Indirizzo <> (IndirizzoInit + ((IndiceWord * 2))) Then
-                            appo = appo
+                        ' A group is written from its first address on, so a gap inside it fails
+                        ' the update rather than shifting the words after it.
+                        If Indirizzo <> (IndirizzoInit + ((IndiceWord And ((TEraseSize / 2) - 1)) * 2)) Then
+                            appo = False
                         End If
 
                         'se e' il primo byte mando l'indirizzo dove scrivere

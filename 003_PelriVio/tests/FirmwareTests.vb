@@ -61,15 +61,57 @@ Public Class FirmwareTests
         Assert.Equal(Attese, IO.File.ReadAllLines(Dump))
     End Sub
 
+    ''' <summary>
+    ''' An update file for the stand-in with word a holding the bytes a mod 256 and a \ 256, ending in
+    ''' a blank line. Six-digit addresses and three-digit bytes give lines that Decodifica leaves as
+    ''' they are.
+    ''' </summary>
+    Private Shared Function FileDi(Indirizzi As IEnumerable(Of Integer)) As String
+        Dim File = Path.GetTempFileName()
+        IO.File.WriteAllLines(File, {"174"}.Concat(Indirizzi.Select(Function(a) a.ToString("000000") & ":" & (a Mod 256).ToString("000") & ":" & (a \ 256).ToString("000"))).Concat({""}))
+        Return File
+    End Function
+
     <Fact>
-    Public Sub FileForAnotherInstrumentIsRefused()
+    Public Sub ShortFirstBlockIsPaddedAndWritten()
+        ' 100 words in the block at &H800, then ten above it: the second pass reads past the block
+        ' and pads it at the end of the file.
+        Dim Indirizzi = Enumerable.Range(0, 100).Select(Function(i) &H800 + 2 * i).Concat(Enumerable.Range(0, 10).Select(Function(i) &HA00 + 2 * i)).ToList()
+        Dim File = FileDi(Indirizzi), Dump = Environment.GetEnvironmentVariable("INSTRUMENT_FLASH_DUMP")
+        IO.File.WriteAllText(Dump, "")
+        Dim Fatto As Boolean, Errore As Exception = Nothing
+        ' On a thread of its own, so that an update that never ends fails the test.
+        Dim Lavoro As New Threading.Thread(Sub()
+                                               Try
+                                                   Fatto = Updater.ScriviFirmwareCPU("IP:127.0.0.1:1001", File)
+                                               Catch ex As Exception
+                                                   Errore = ex
+                                               End Try
+                                           End Sub)
+        Lavoro.Start()
+        Dim Finito = Lavoro.Join(60000)
+        If Not Finito Then Lavoro.Abort()
+        IO.File.Delete(File)
+        Assert.True(Finito)
+        Assert.Null(Errore)
+        Assert.True(Fatto)
+        Threading.SpinWait.SpinUntil(Function() New FileInfo(Dump).Length > 0, 3000)
+        Assert.Equal(Indirizzi.Select(Function(a) a & ":" & a Mod 256 & ":" & a \ 256), IO.File.ReadAllLines(Dump))
+    End Sub
+
+    <Fact>
+    Public Sub FileForAnotherInstrumentOrWithAGapIsRefused()
         Dim File = Path.GetTempFileName()
         IO.File.WriteAllLines(File, {"151", "2048:1:2"})
+        ' A word missing inside a write group.
+        Dim Buco = FileDi(Enumerable.Range(0, 40).Where(Function(i) i <> 5).Select(Function(i) &HA00 + 2 * i))
         Try
             Assert.False(Aggiorna("IP:127.0.0.1:1001", File))
-            Assert.Equal({"Start", "Errore 4", "End False"}, Eventi)
+            Assert.False(Aggiorna("IP:127.0.0.1:1001", Buco))
+            Assert.Equal({"Start", "Errore 4", "End False", "Start", "Errore 4", "End False"}, Eventi)
         Finally
             IO.File.Delete(File)
+            IO.File.Delete(Buco)
         End Try
     End Sub
 
