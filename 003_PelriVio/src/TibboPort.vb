@@ -378,14 +378,15 @@ Public Class TibboPort
     End Sub
 
     ''' <summary>
-    ''' The timer goes off first, so Running is False inside Completed handlers, while Request still
-    ''' holds the finished kind until after the event.
+    ''' The timer goes off and the socket and request are released first, so Running is False inside
+    ''' Completed handlers, and a handler can start the next operation.
     ''' </summary>
     Private Sub StopComm()
         Timer1.Enabled = False
         FaseElenco = FaseComm.idle
-        RaiseEvent Completed()
+        Socket1.Close()
         Request = TipoRichiesta.Close
+        RaiseEvent Completed()
     End Sub
 
 End Class
