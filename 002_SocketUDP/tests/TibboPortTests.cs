@@ -58,6 +58,29 @@ namespace CommLibrary.Tests
         }
 
         [Fact]
+        public void SetupStartedByTheCompletedHandlerRuns()
+        {
+            var port = new GenericComm.TibboPort();
+            var done = new ManualResetEventSlim();
+            int completed = 0;
+            port.Completed += (s, e) =>
+            {
+                if (++completed == 1) port.StartSetupPort(Tro2, "127.0.0.1", "255.255.0.0", "127.0.0.252", "Z.Q.K.", "TRO2");
+                else done.Set();
+            };
+            port.StartReadIP(Tro2);
+            try
+            {
+                Assert.True(done.Wait(40000));
+                Assert.Equal(new[] { "127.0.0.1", "255.255.0.0", "127.0.0.252" }, ReadSettings());
+            }
+            finally
+            {
+                Setup("127.0.0.1", "255.0.0.0", "127.0.0.254");
+            }
+        }
+
+        [Fact]
         public void StoppedReadOfAnAbsentDeviceCompletesAfterTheWait()
         {
             var port = new GenericComm.TibboPort();
@@ -97,6 +120,28 @@ namespace CommLibrary.Tests
             Assert.Throws<TimeoutException>(() => socket.ReadByte());
             Assert.InRange(watch.ElapsedMilliseconds, 300, 2000);
             Assert.Throws<TimeoutException>(() => socket.ReadBytes(new byte[4], 4));
+            socket.Close();
+            Assert.False(socket.IsOpen);
+        }
+
+        [Fact]
+        public void SocketReplacedAfterATimeoutStillBroadcasts()
+        {
+            var listener = new UdpClient(new IPEndPoint(IPAddress.Any, 0)) { Client = { ReceiveTimeout = 2000 } };
+            var socket = new SocketUDP.SocketUDP { ReadTimeout = 300 };
+            socket.Connect(IPAddress.Parse("127.255.255.255"), ((IPEndPoint)listener.Client.LocalEndPoint).Port);
+            try
+            {
+                Assert.Throws<TimeoutException>(() => socket.ReadByte());
+                socket.Send(new byte[] { 7 }, 1);
+                IPEndPoint from = null;
+                Assert.Equal(new byte[] { 7 }, listener.Receive(ref from));
+            }
+            finally
+            {
+                socket.Close();
+                listener.Close();
+            }
         }
     }
 }

@@ -83,7 +83,17 @@ namespace CommLibrary
                 }
             }
         }
-        public int ReadTimeout { get { return _ReadTimeout; } set { _ReadTimeout = value; } }
+        public int ReadTimeout
+        {
+            get { return _ReadTimeout; }
+            set
+            {
+                _ReadTimeout = value;
+                // An open port takes the new value at once.
+                if (TipoComm == tipoporta.tipoRS) Comm1.ReadTimeout = value;
+                if (TipoComm == tipoporta.tipoETH) Socket1.ReadTimeout = value;
+            }
+        }
 
         public byte ReadByte()
         {
@@ -100,7 +110,7 @@ namespace CommLibrary
         {
             switch (TipoComm)
             {
-                case tipoporta.tipoRS: Comm1.Read(buffer, 0, count); break;
+                case tipoporta.tipoRS: for (int letti = 0; letti < count; ) letti += Comm1.Read(buffer, letti, count - letti); break;
                 case tipoporta.tipoUSB: USB.ReadBytes(buffer, count); break;
                 case tipoporta.tipoETH: Socket1.ReadBytes(buffer, count); break;
                 default: throw new Exception("Port Type not supported");
@@ -376,7 +386,7 @@ namespace CommLibrary
                     var NewDev = new DeviceInfo(MAC, IP, Type, Owner, Device, verFirm, verBuild, Hardware);
                     Devices.Add(NewDev);
 
-                    InterfaceType = "A";
+                    InterfaceType = Type;
                     RaiseNewDevice(MAC, Owner, Device);
                     RaiseNewIP(MAC, IP);
                     RaiseNewPortNumber(MAC, 1001.ToString());
@@ -543,7 +553,7 @@ namespace CommLibrary
             {
                 IPEndPoint Sender = new IPEndPoint(IPAddress.Any, 65535);
                 Timer1.Stop();
-                byte[] ReceiveBytes = new byte[100];
+                byte[] ReceiveBytes = new byte[0];
                 SocketTX.ReadTimeout = 1;
                 try { SocketTX.ReadBytes(ref ReceiveBytes, 1, ref Sender); }
                 catch (Exception) { }
@@ -1049,9 +1059,11 @@ namespace CommLibrary
             {
                 Timer1.Stop();
                 FaseElenco = FaseComm.idle;
+                // Request is released before Running, so a caller that waits for Running to end,
+                // or a Completed handler, can start the next operation.
+                Request = TipoRichiesta.Close;
                 Running = false;
                 RaiseCompleted();
-                Request = TipoRichiesta.Close;
             }
 
             public class DeviceInfo
@@ -1251,7 +1263,15 @@ namespace CommLibrary
                 }
                 else
                 {
+                    // A later interface may bind: then the scan runs from there.
+                    running = true;
                     ScansioneInterfacciaCompletata();
+                    if (running)
+                    {
+                        Timer1.Interval = 20;
+                        Timer1.AutoReset = false;
+                        Timer1.Start();
+                    }
                 }
             }
             public void StopComm()

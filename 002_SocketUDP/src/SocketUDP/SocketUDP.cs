@@ -31,13 +31,15 @@ namespace SocketUDP
         }
 
         /// <summary>
-        /// Only creates the sockets; nothing is bound or connected here.
+        /// Only creates the sockets and binds the first to a free local port; nothing is connected
+        /// here.
         /// </summary>
         public void Connect(IPAddress IP, int Port)
         {
                 EndPoint = new IPEndPoint(IP, Port);
                 socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
                 socket.EnableBroadcast = true;
+                socket.Bind(new IPEndPoint(IPAddress.Any, 0));
                 noCoreSocket = new UdpClient();
                 noCoreSocket.EnableBroadcast = true;
         }
@@ -71,8 +73,12 @@ namespace SocketUDP
                     Receive(ref EndPoint);
                     if (StopWatch.ElapsedMilliseconds > _ReadTimeout)
                     {
-                        // A fresh socket replaces the current one on timeout.
+                        // A fresh socket, set up as in Connect, replaces the current one on
+                        // timeout; closing the old one ends its pending receive.
+                        socket.Dispose();
                         socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
+                        socket.EnableBroadcast = true;
+                        socket.Bind(new IPEndPoint(IPAddress.Any, 0));
                         throw new System.TimeoutException("ReadByte timeout in SocketUDP Exception");
                     }
                 }
@@ -96,7 +102,10 @@ namespace SocketUDP
                         Buffer[index++] = BufferTemp.Dequeue();
                     if (StopWatch.ElapsedMilliseconds > _ReadTimeout)
                     {
+                        socket.Dispose();
                         socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
+                        socket.EnableBroadcast = true;
+                        socket.Bind(new IPEndPoint(IPAddress.Any, 0));
                         throw new System.TimeoutException("ReadByte in SocketUDP Exception");
                     }
                 }
@@ -137,7 +146,9 @@ namespace SocketUDP
             if (socket != null)
             {
                 socket.Dispose();
+                socket = null;
             }
+            if (noCoreSocket != null) noCoreSocket.Close();
             noCoreSocket = null;
         }
         public bool IsOpen

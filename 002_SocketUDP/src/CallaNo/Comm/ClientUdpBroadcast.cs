@@ -111,7 +111,9 @@ namespace CallaNo.Comm
         void Connect(UnicastIPAddressInformation uip)
         {
             IPEndPoint sorgente = new IPEndPoint(uip.Address, 0);
-            // Port 0 lets the system pick a free local port on the chosen address.
+            // Port 0 lets the system pick a free local port on the chosen address. The socket of an
+            // earlier bind is closed first.
+            if (noCoreSocket != null) noCoreSocket.Close();
             noCoreSocket = new UdpClient(sorgente);
             noCoreSocket.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, optionValue: 1);
             // DontRoute keeps datagrams off the gateway, so they reach the local segment only.
