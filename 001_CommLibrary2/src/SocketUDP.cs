@@ -82,8 +82,9 @@ namespace CommLibrary2
           Receive(ref EndPoint);
           if (timeoutwatch.ElapsedMilliseconds > _ReadTimeout)
           {
-            // A fresh socket replaces the old one, so the receive still pending on it is
-            // abandoned.
+            // A fresh socket replaces the old one, which is closed so the receive still pending
+            // on it ends.
+            socket.Dispose();
             socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
             throw new TimeoutException("ReadByte timeout in SocketUDP Exception");
           }
@@ -110,6 +111,7 @@ namespace CommLibrary2
           Buffer[Index++] = BufferTemp.Dequeue();
           if (timeoutwatch.ElapsedMilliseconds > _ReadTimeout)
           {
+            socket.Dispose();
              socket =new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
             throw new TimeoutException("ReadByte in SocketUDP Exception");
           }
@@ -150,7 +152,9 @@ namespace CommLibrary2
       if (socket != null)
       {
         socket.Dispose();
+        socket = null;
       }
+      if (noCoreSocket != null) noCoreSocket.Close();
       noCoreSocket = null;
     }
 
