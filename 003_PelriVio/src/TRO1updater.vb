@@ -324,7 +324,7 @@ Public Class TRO1updater
     ''' <summary>
     ''' Writes the file in one of two passes: False writes the lines from &amp;H800 + TBufferSize
     ''' upward, True writes the block starting at &amp;H800. Returns False on a version mismatch, a
-    ''' cancel or any failed reply. File number 1 is closed on return.
+    ''' cancel, a gap inside a write group or any failed reply. File number 1 is closed on return.
     ''' </summary>
     Private Function WriteCode(ByVal NomeFile As String, ByVal UltimoBanco As Boolean) As Boolean
         Dim Line As String = ""
