@@ -355,7 +355,8 @@ Public Class TRO1updater
         ' start of the file. A version of 0 means no reply.
         If Versione > 0 Then
 
-            'apro il file, chiuso prima se un aggiornamento interrotto lo ha lasciato aperto
+            'apro il file
+            ' It is closed first, in case an update that stopped on an exception left it open.
             FileClose(1)
             FileOpen(1, NomeFile, OpenMode.Input)
 
