@@ -37,9 +37,7 @@ namespace SocketUDP
         public void Connect(IPAddress IP, int Port)
         {
                 EndPoint = new IPEndPoint(IP, Port);
-                socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
-                socket.EnableBroadcast = true;
-                socket.Bind(new IPEndPoint(IPAddress.Any, 0));
+                socket = NuovoSocket();
                 noCoreSocket = new UdpClient();
                 noCoreSocket.EnableBroadcast = true;
         }
@@ -76,9 +74,7 @@ namespace SocketUDP
                         // A fresh socket, set up as in Connect, replaces the current one on
                         // timeout; closing the old one ends its pending receive.
                         socket.Dispose();
-                        socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
-                        socket.EnableBroadcast = true;
-                        socket.Bind(new IPEndPoint(IPAddress.Any, 0));
+                        socket = NuovoSocket();
                         throw new System.TimeoutException("ReadByte timeout in SocketUDP Exception");
                     }
                 }
@@ -103,9 +99,7 @@ namespace SocketUDP
                     if (StopWatch.ElapsedMilliseconds > _ReadTimeout)
                     {
                         socket.Dispose();
-                        socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
-                        socket.EnableBroadcast = true;
-                        socket.Bind(new IPEndPoint(IPAddress.Any, 0));
+                        socket = NuovoSocket();
                         throw new System.TimeoutException("ReadByte in SocketUDP Exception");
                     }
                 }
@@ -150,6 +144,16 @@ namespace SocketUDP
             }
             if (noCoreSocket != null) noCoreSocket.Close();
             noCoreSocket = null;
+        }
+        /// <summary>
+        /// The socket for the stored EndPoint: broadcasts allowed, bound to a free local port.
+        /// </summary>
+        private static Socket NuovoSocket()
+        {
+            Socket nuovo = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
+            nuovo.EnableBroadcast = true;
+            nuovo.Bind(new IPEndPoint(IPAddress.Any, 0));
+            return nuovo;
         }
         public bool IsOpen
         {
