@@ -2,7 +2,7 @@
 ''' Configurazione del dispositivo da inviare alla scheda. Questo profilo è indipendente dal tipo di misura e viene inviato
 ''' una volta sola. Poi in base alla misura che si vuole eseguire va inviato il profilo di misura specifico.
 ''' </summary>
-Public Class DrariRen
+Public Class C_TROconfig
     ''' <summary>
     ''' Sinottico is written as a number under the ServiceProtocol key, so these values must not
     ''' change once profiles have been saved.
@@ -41,7 +41,7 @@ Public Class DrariRen
     ''' Clone allocates a new Measure array, so this copy does not share RalvaVik objects with
     ''' Source.
     ''' </summary>
-    Public Sub New(ByVal Source As DrariRen)
+    Public Sub New(ByVal Source As C_TROconfig)
         Clone(Source)
     End Sub
 
@@ -377,7 +377,7 @@ Public Class DrariRen
     ''' The Measure array is rebuilt with Source's length. Each entry is a new RalvaVik filled
     ''' from Source, so the two profiles do not share measure objects.
     ''' </summary>
-    Public Sub Clone(ByRef Source As DrariRen)
+    Public Sub Clone(ByRef Source As C_TROconfig)
         Dim I As Int16
         Me.Name = Source.Name
         Me.TipoTRO = Source.InstrumentType

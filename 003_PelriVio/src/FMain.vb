@@ -3,7 +3,7 @@
 ''' </summary>
 Public Class FMain
     Private Porta As String = ""
-    Private Profilo As DrariRen
+    Private Profilo As C_TROconfig
     Private WithEvents Updater As New TRO1updater
 
     Private Sub FMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -15,7 +15,7 @@ Public Class FMain
     ''' List index 0 is TRO AUTOMATION (typeZENRATIA), 1 is TRO 2 (typeTRO2OP).
     ''' </summary>
     Private Sub NuovoProfilo()
-        Profilo = New DrariRen(CType(lstTipo.SelectedIndex + 1, TROType))
+        Profilo = New C_TROconfig(CType(lstTipo.SelectedIndex + 1, TROType))
         lblProfilo.Text = Profilo.Name
     End Sub
 

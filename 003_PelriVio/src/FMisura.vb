@@ -2,14 +2,14 @@ Imports ZENRATIA
 Imports ClsDataBase
 Public Class FMisura
 
-    Private Profilo As DrariRen
+    Private Profilo As C_TROconfig
     Private MeasureIndex As Integer
 
 
     ''' <summary>
     ''' This must be called before the form is shown, because Load reads Profilo and MeasureIndex.
     ''' </summary>
-    Public Sub Setup(ByRef Profile As DrariRen, ByVal Index As Integer)
+    Public Sub Setup(ByRef Profile As C_TROconfig, ByVal Index As Integer)
         Profilo = Profile
         MeasureIndex = Index
     End Sub

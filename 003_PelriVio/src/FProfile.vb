@@ -1,11 +1,11 @@
 Public Class FProfile
-    Public Profilo As DrariRen
-    Private ProfileTemp As DrariRen
+    Public Profilo As C_TROconfig
+    Private ProfileTemp As C_TROconfig
 
     Private Sub FProfile_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' ProfileTemp is the working copy that the list shows and that add, modify and delete
         ' change. It is passed to Profilo.Clone only when OK passes its checks.
-        ProfileTemp = New DrariRen(Profilo)
+        ProfileTemp = New C_TROconfig(Profilo)
 
         txtNome.Text = Profilo.Name
         txtIndirizzo.Text = Profilo.IndirizzoRS485

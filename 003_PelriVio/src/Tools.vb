@@ -4,7 +4,7 @@ Module Tools
     ''' referred to, so the caller's reference ends up pointing at the new object. Profilo itself is
     ''' only read.
     ''' </summary>
-    Public Sub CreaProfiloVB6(ByRef ProfiloVB6 As TroConfig.ProfiloTro, ByVal Profilo As DrariRen)
+    Public Sub CreaProfiloVB6(ByRef ProfiloVB6 As TroConfig.ProfiloTro, ByVal Profilo As C_TROconfig)
         Dim I As Short
         ProfiloVB6 = New TroConfig.ProfiloTro
         ProfiloVB6.Nome = Profilo.Name
@@ -95,7 +95,7 @@ Module Tools
     ''' Builds a new current profile from an older one and replaces whatever Profilo referred to.
     ''' ProfiloVB6 is only read.
     ''' </summary>
-    Public Sub ImportaProfiloVB6(ByRef Profilo As DrariRen, ByVal ProfiloVB6 As TroConfig.ProfiloTro)
+    Public Sub ImportaProfiloVB6(ByRef Profilo As C_TROconfig, ByVal ProfiloVB6 As TroConfig.ProfiloTro)
         Dim I As Short
         ' Starts as typeUnknow and stays that way unless the older type is exactly typeZENRATIA or
         ' typeTRO2OP. This differs from CreaProfiloVB6, which maps every non-ZENRATIA type to
@@ -111,7 +111,7 @@ Module Tools
         End If
         ' The profile is created with the resolved type before anything is copied, because the
         ' loop below takes its count from Profilo.InstrumentType.
-        Profilo = New DrariRen(type)
+        Profilo = New C_TROconfig(type)
         Profilo.Name = ProfiloVB6.Nome
         Profilo.Sinottico = ProfiloVB6.TipoSinottico
         Profilo.IndirizzoRS485 = ProfiloVB6.IndirizzoRS485

@@ -6,8 +6,8 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class ProfileTests
 
-    Private Shared Function Campione() As DrariRen
-        Dim Profilo As New DrariRen(TROType.typeZENRATIA)
+    Private Shared Function Campione() As C_TROconfig
+        Dim Profilo As New C_TROconfig(TROType.typeZENRATIA)
         Profilo.Name = "Line 7"
         Profilo.IndirizzoRS485 = 5
         Profilo.SpeedRS485 = 38400
@@ -27,7 +27,7 @@ Public Class ProfileTests
         Return Profilo
     End Function
 
-    Private Shared Sub StessoProfilo(Atteso As DrariRen, Letto As DrariRen, Segnali As Boolean())
+    Private Shared Sub StessoProfilo(Atteso As C_TROconfig, Letto As C_TROconfig, Segnali As Boolean())
         Assert.Equal(Atteso.Name, Letto.Name)
         Assert.Equal(Atteso.IndirizzoRS485, Letto.IndirizzoRS485)
         Assert.Equal(Atteso.SpeedRS485, Letto.SpeedRS485)
@@ -55,7 +55,7 @@ Public Class ProfileTests
         Try
             Dim Profilo = Campione()
             Assert.True(Profilo.SalvaFile(File))
-            Dim Letto As New DrariRen(TROType.typeZENRATIA)
+            Dim Letto As New C_TROconfig(TROType.typeZENRATIA)
             Assert.True(Letto.CaricaFile(File))
             StessoProfilo(Profilo, Letto, New Boolean() {})
         Finally
@@ -71,7 +71,7 @@ Public Class ProfileTests
         Assert.Equal(7, Vecchio.nInput(2, TroConfig.TYP_INPUT_DLL.typInputSelA))
         Assert.Equal(8, Vecchio.nOutput(2, TroConfig.TYP_OUTPUT_DLL.typOutputCheckPoint2))
         Assert.Equal("Basic", Vecchio.NomeMisura(3))
-        Dim Ritorno As DrariRen = Nothing
+        Dim Ritorno As C_TROconfig = Nothing
         ImportaProfiloVB6(Ritorno, Vecchio)
         Assert.Equal(TROType.typeZENRATIA, Ritorno.InstrumentType)
         StessoProfilo(Profilo, Ritorno, Nothing)
@@ -94,7 +94,7 @@ Public Class ProfileTests
 
     <Fact>
     Public Sub ProfileEditorWorksOnItsCopyUntilOK()
-        Dim Profilo As New DrariRen(TROType.typeZENRATIA)
+        Dim Profilo As New C_TROconfig(TROType.typeZENRATIA)
         Dim F As New FProfile With {.Profilo = Profilo}
         F.Show()
         Dim FMisura = PelriVio.My.MyProject.Forms.FMisura
@@ -214,7 +214,7 @@ Public Class ProfileTests
 
     <Fact>
     Public Sub NewProfilesGetTheDefaultPortsOfTheirInstrument()
-        Dim Zen As New DrariRen(TROType.typeZENRATIA), Tro2 As New DrariRen(TROType.typeTRO2OP)
+        Dim Zen As New C_TROconfig(TROType.typeZENRATIA), Tro2 As New C_TROconfig(TROType.typeTRO2OP)
         Assert.Equal({1, 4, 5, 6, 7, 3}, {Zen.Measure(1)(Signals.InputSTART), Zen.Measure(1)(Signals.OutputGOOD), Zen.Measure(1)(Signals.OutputREJECTED), Zen.Measure(1)(Signals.OutputGO), Zen.Measure(1)(Signals.OutputCONCTACT), Zen.Measure(1)(Signals.InputTDC)})
         Assert.Equal({2, 0, 3, 1}, {Tro2.Measure(0)(Signals.InputSTART), Tro2.Measure(0)(Signals.InputTDC), Tro2.Measure(1)(Signals.InputSTART), Tro2.Measure(1)(Signals.InputTDC)})
         Assert.Equal(Transducers.Analog4, Tro2.Measure(1).TrasdY)
@@ -225,7 +225,7 @@ Public Class ProfileTests
     <Fact>
     Public Sub CloneKeepsEveryPortAndAxisSetting()
         Dim Origine = Campione()
-        Dim Copia As New DrariRen(Origine)
+        Dim Copia As New C_TROconfig(Origine)
         StessoProfilo(Origine, Copia, Nothing)
         Copia.Measure(1)(Signals.InputSELECT_A) = 9
         Assert.Equal(6, Origine.Measure(1)(Signals.InputSELECT_A))
