@@ -15,7 +15,7 @@ Public Class C_TROconfig
     ''' <summary>
     ''' Collezione di misure possibili
     ''' </summary>
-    Public Measure() As RalvaVik
+    Public Measure() As C_TROmeasure
     Public Name As String
 
     Public Sinottico As TipoSinottico   'Tipo di sinottico da associare
@@ -38,7 +38,7 @@ Public Class C_TROconfig
     Private MaxMeasure As Integer
 
     ''' <summary>
-    ''' Clone allocates a new Measure array, so this copy does not share RalvaVik objects with
+    ''' Clone allocates a new Measure array, so this copy does not share C_TROmeasure objects with
     ''' Source.
     ''' </summary>
     Public Sub New(ByVal Source As C_TROconfig)
@@ -71,7 +71,7 @@ Public Class C_TROconfig
         ' type, or these writes throw IndexOutOfRangeException.
         ReDim Measure(ZENRATIA.NumberMeasureMax(InstrumentType) - 1)
         For PortaRS485 = 0 To UBound(Measure)
-            Measure(PortaRS485) = New RalvaVik(InstrumentType)
+            Measure(PortaRS485) = New C_TROmeasure(InstrumentType)
         Next
         ' Encoder 1 su Press 1 / Encoder 2 su Press 2
         Measure(0).TrasdX = ZENRATIA.Transducers.Encoder1
@@ -117,7 +117,7 @@ Public Class C_TROconfig
                 Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputGO) = PortaRS485 * 4 + 2
                 Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputCONCTACT) = PortaRS485 * 4 + 3
             End If
-            ' The TDC port depends on the X encoder, not on the measure index. Every RalvaVik
+            ' The TDC port depends on the X encoder, not on the measure index. Every C_TROmeasure
             ' starts on Encoder1, so measures left NOT_USED also receive the Encoder1 TDC port.
             If Measure(PortaRS485).TrasdX = ZENRATIA.Transducers.Encoder1 Then
                 If InstrumentType = ZENRATIA.TROType.typeZENRATIA Then
@@ -374,7 +374,7 @@ Public Class C_TROconfig
     End Function
 
     ''' <summary>
-    ''' The Measure array is rebuilt with Source's length. Each entry is a new RalvaVik filled
+    ''' The Measure array is rebuilt with Source's length. Each entry is a new C_TROmeasure filled
     ''' from Source, so the two profiles do not share measure objects.
     ''' </summary>
     Public Sub Clone(ByRef Source As C_TROconfig)
@@ -391,7 +391,7 @@ Public Class C_TROconfig
 
         ReDim Me.Measure(Source.NumberOfMeasures - 1)
         For I = 0 To CInt(Me.NumberOfMeasures - 1)
-            Me.Measure(I) = New RalvaVik(Me.TipoTRO)
+            Me.Measure(I) = New C_TROmeasure(Me.TipoTRO)
             Me.Measure(I).Clone(Source.Measure(I))
         Next
     End Sub
@@ -400,7 +400,7 @@ Public Class C_TROconfig
     End Function
 End Class
 ' Configurazione della singola misura
-Public Class RalvaVik
+Public Class C_TROmeasure
     Implements ICloneable
     Public Type As ZENRATIA.MeasureType
     ''' <summary>
@@ -525,7 +525,7 @@ Public Class RalvaVik
     ''' <summary>
     ''' This skips the defaults of New(InstrumentType): every value, Instrument too, comes from Source.
     ''' </summary>
-    Public Sub New(ByVal Source As RalvaVik)
+    Public Sub New(ByVal Source As C_TROmeasure)
         Instrument = Source.Instrument
         Clone(Source)
     End Sub
@@ -541,7 +541,7 @@ Public Class RalvaVik
     ''' <summary>
     ''' Copies every field but Instrument, and every port as it is, into a port array of its own.
     ''' </summary>
-    Public Overloads Sub Clone(ByVal Misura As RalvaVik)
+    Public Overloads Sub Clone(ByVal Misura As C_TROmeasure)
         Name = Misura.Name
         Type = Misura.Type
         OperazioniSelezionabili = Misura.OperazioniSelezionabili

@@ -63,7 +63,7 @@ Public Class FMisura
     Private Sub btnAddSignal_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddSignal.Click
 
         ' The signal dialog gets the type currently selected in the list.
-        Dim NewMeasure As New RalvaVik(Profilo.Measure(MeasureIndex))
+        Dim NewMeasure As New C_TROmeasure(Profilo.Measure(MeasureIndex))
         NewMeasure.Type = CType(lstTipoMisura.SelectedIndex, MeasureType)
 
         FSignal.Setup(NewMeasure)

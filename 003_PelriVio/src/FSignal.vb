@@ -1,5 +1,5 @@
 Public Class FSignal
-    Dim Misura As RalvaVik
+    Dim Misura As C_TROmeasure
     Public Signal As ZENRATIA.Signals
     Dim ListaSegnali() As ZENRATIA.Signals
     Public PortNumber As Integer
@@ -7,7 +7,7 @@ Public Class FSignal
     ''' <summary>
     ''' Must be called before the form loads, since Load and the handlers read Misura.
     ''' </summary>
-    Public Sub Setup(Measure As RalvaVik)
+    Public Sub Setup(Measure As C_TROmeasure)
         Misura = Measure
     End Sub
     Private Sub FSignal_Load(sender As Object, e As EventArgs) Handles MyBase.Load

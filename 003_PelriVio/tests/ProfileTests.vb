@@ -229,7 +229,7 @@ Public Class ProfileTests
         StessoProfilo(Origine, Copia, Nothing)
         Copia.Measure(1)(Signals.InputSELECT_A) = 9
         Assert.Equal(6, Origine.Measure(1)(Signals.InputSELECT_A))
-        Assert.Equal(TROType.typeZENRATIA, New RalvaVik(Copia.Measure(0)).Instrument)
+        Assert.Equal(TROType.typeZENRATIA, New C_TROmeasure(Copia.Measure(0)).Instrument)
     End Sub
 
 End Class
