@@ -250,7 +250,7 @@ Public Class C_TROconfig
             ' measure type. The key names come from SignalNameForFile.
             For Each Signal In [Enum].GetValues(GetType(ZENRATIA.Signals))
                 If ZENRATIA.SignalValid(Me.InstrumentType, Measure(PortaRs485 - 1).Type, Signal) Then
-                    xFile.Target = TalnoVo.SignalNameForFile(Signal)
+                    xFile.Target = MeasureConstants.SignalNameForFile(Signal)
                     xFile.Value = Measure(PortaRs485 - 1)(Signal)
                 End If
             Next
@@ -365,7 +365,7 @@ Public Class C_TROconfig
             ' loop; moving it after would filter on the previous value.
             For Each Signal In [Enum].GetValues(GetType(ZENRATIA.Signals))
                 If ZENRATIA.SignalValid(Me.InstrumentType, Measure(Misura - 1).Type, Signal) Then
-                    xFile.Target = TalnoVo.SignalNameForFile(Signal)
+                    xFile.Target = MeasureConstants.SignalNameForFile(Signal)
                     Measure(Misura - 1)(Signal) = xFile.ValInteger
                 End If
             Next
@@ -578,7 +578,7 @@ End Class
 ''' <summary>
 ''' Definizione delle costanti utizzate per la gestione delle misure e dei segnali collegati a essi
 ''' </summary>
-Module TalnoVo
+Module MeasureConstants
     ''' <summary>
     ''' This is display text. Values without a case fall back to the enum member name.
     ''' </summary>

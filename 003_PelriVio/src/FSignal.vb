@@ -23,7 +23,7 @@ Public Class FSignal
         For Each Signal1 As ZENRATIA.Signals In [Enum].GetValues(GetType(ZENRATIA.Signals))
             If ZENRATIA.SignalValid(Misura.Instrument, Misura.Type, Signal1) Then
                 If Misura.SignalIsInput(Signal1) Then
-                    lstTipoSegnale.Items.Add("Input " & TalnoVo.SignalName(Signal1))
+                    lstTipoSegnale.Items.Add("Input " & MeasureConstants.SignalName(Signal1))
                     ListaSegnali(lstTipoSegnale.Items.Count - 1) = Signal1
                     ' ListaSegnali must be filled before SelectedIndex is set, because the change
                     ' runs Aggiorna, which reads the signal at that index.
@@ -35,7 +35,7 @@ Public Class FSignal
         For Each Signal1 As ZENRATIA.Signals In [Enum].GetValues(GetType(ZENRATIA.Signals))
             If ZENRATIA.SignalValid(Misura.Instrument, Misura.Type, Signal1) Then
                 If Misura.SignalIsOutput(Signal1) Then
-                    lstTipoSegnale.Items.Add("Output " & TalnoVo.SignalName(Signal1))
+                    lstTipoSegnale.Items.Add("Output " & MeasureConstants.SignalName(Signal1))
                     ListaSegnali(lstTipoSegnale.Items.Count - 1) = Signal1
                     If Signal = Signal1 Then lstTipoSegnale.SelectedIndex = lstTipoSegnale.Items.Count - 1
                 End If
