@@ -50,7 +50,7 @@ Public Class C_TROconfig
     ''' starts at -1, and only the ports set below get real numbers.
     ''' </summary>
     Public Sub New(Optional ByVal Type As ZENRATIA.TROType = ZENRATIA.TROType.typeUnknow)
-        Dim PortaRS485 As Integer
+        Dim Misura As Integer
         TipoTRO = Type
         If TipoTRO = ZENRATIA.TROType.typeUnknow Then
             Name = "[Empty]"
@@ -70,8 +70,8 @@ Public Class C_TROconfig
         ' Measure(0) and Measure(1), so NumberMeasureMax must be at least 2 for every instrument
         ' type, or these writes throw IndexOutOfRangeException.
         ReDim Measure(ZENRATIA.NumberMeasureMax(InstrumentType) - 1)
-        For PortaRS485 = 0 To UBound(Measure)
-            Measure(PortaRS485) = New C_TROmeasure(InstrumentType)
+        For Misura = 0 To UBound(Measure)
+            Measure(Misura) = New C_TROmeasure(InstrumentType)
         Next
         ' Encoder 1 su Press 1 / Encoder 2 su Press 2
         Measure(0).TrasdX = ZENRATIA.Transducers.Encoder1
@@ -102,35 +102,35 @@ Public Class C_TROconfig
         Measure(1).Name = "Press 2"
         Measure(1).Type = ZENRATIA.MeasureType.PRESS
         ' PORTE DI RIFERIMENTO PER LE MISURE
-        For PortaRS485 = 0 To ZENRATIA.NumberMeasureMax(InstrumentType) - 1
+        For Misura = 0 To ZENRATIA.NumberMeasureMax(InstrumentType) - 1
             ' Only PRESS measures, which are Measure(0) and Measure(1) here, get START and output
             ' ports. Each measure owns four outputs starting at index * 4. For example, Measure(1)
             ' gets START 1 on ZENRATIA or 3 otherwise, GOOD 4, REJECTED 5, GO 6 and CONTACT 7.
-            If Measure(PortaRS485).Type <> ZENRATIA.MeasureType.NOT_USED Then
+            If Measure(Misura).Type <> ZENRATIA.MeasureType.NOT_USED Then
                 If InstrumentType = ZENRATIA.TROType.typeZENRATIA Then
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputSTART) = PortaRS485
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputSTART) = Misura
                 Else
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputSTART) = PortaRS485 + 2
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputSTART) = Misura + 2
                 End If
-                Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputGOOD) = PortaRS485 * 4 + 0
-                Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputREJECTED) = PortaRS485 * 4 + 1
-                Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputGO) = PortaRS485 * 4 + 2
-                Measure(PortaRS485).InOutPort(ZENRATIA.Signals.OutputCONCTACT) = PortaRS485 * 4 + 3
+                Measure(Misura).InOutPort(ZENRATIA.Signals.OutputGOOD) = Misura * 4 + 0
+                Measure(Misura).InOutPort(ZENRATIA.Signals.OutputREJECTED) = Misura * 4 + 1
+                Measure(Misura).InOutPort(ZENRATIA.Signals.OutputGO) = Misura * 4 + 2
+                Measure(Misura).InOutPort(ZENRATIA.Signals.OutputCONCTACT) = Misura * 4 + 3
             End If
             ' The TDC port depends on the X encoder, not on the measure index. Every C_TROmeasure
             ' starts on Encoder1, so measures left NOT_USED also receive the Encoder1 TDC port.
-            If Measure(PortaRS485).TrasdX = ZENRATIA.Transducers.Encoder1 Then
+            If Measure(Misura).TrasdX = ZENRATIA.Transducers.Encoder1 Then
                 If InstrumentType = ZENRATIA.TROType.typeZENRATIA Then
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputTDC) = 2
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputTDC) = 2
                 Else
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputTDC) = 0
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputTDC) = 0
                 End If
             End If
-            If Measure(PortaRS485).TrasdX = ZENRATIA.Transducers.Encoder2 Then
+            If Measure(Misura).TrasdX = ZENRATIA.Transducers.Encoder2 Then
                 If InstrumentType = ZENRATIA.TROType.typeZENRATIA Then
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputTDC) = 3
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputTDC) = 3
                 Else
-                    Measure(PortaRS485).InOutPort(ZENRATIA.Signals.InputTDC) = 1
+                    Measure(Misura).InOutPort(ZENRATIA.Signals.InputTDC) = 1
                 End If
             End If
         Next
@@ -160,7 +160,7 @@ Public Class C_TROconfig
     ''' already be open.
     ''' </summary>
     Public Sub Salva(ByVal xFile As CIniFile)
-        Dim PortaRs485 As Integer
+        Dim Misura As Integer
         Dim Signal As ZENRATIA.Signals
 
         xFile.chiave = "GENERAL"
@@ -190,68 +190,68 @@ Public Class C_TROconfig
             xFile.Value = Me.OutputClear
         End If
         ' Salvo le informazioni sulle misure
-        For PortaRs485 = 1 To Measure.Count
+        For Misura = 1 To Measure.Count
             ' Section numbers start at 1, so Measure(0) is stored as MEASURE1.
-            xFile.chiave = "MEASURE" & PortaRs485
+            xFile.chiave = "MEASURE" & Misura
             xFile.Target = "Name"
-            xFile.Value = Measure(PortaRs485 - 1).Name
+            xFile.Value = Measure(Misura - 1).Name
             xFile.Target = "Type"
-            xFile.Value = Measure(PortaRs485 - 1).Type
+            xFile.Value = Measure(Misura - 1).Type
             xFile.Target = "SelectableOp"
-            xFile.Value = Measure(PortaRs485 - 1).OperazioniSelezionabili
+            xFile.Value = Measure(Misura - 1).OperazioniSelezionabili
             xFile.Target = "OpArePhases"
-            xFile.Value = Measure(PortaRs485 - 1).ConFasi
+            xFile.Value = Measure(Misura - 1).ConFasi
             xFile.Target = "SlaveMode"
-            xFile.Value = Measure(PortaRs485 - 1).SlaveMode
+            xFile.Value = Measure(Misura - 1).SlaveMode
             xFile.Target = "ExtStop"
-            xFile.Value = Measure(PortaRs485 - 1).StopExt
+            xFile.Value = Measure(Misura - 1).StopExt
             xFile.Target = "SelOpOnStart"
-            xFile.Value = Measure(PortaRs485 - 1).SelOpOnStart
+            xFile.Value = Measure(Misura - 1).SelOpOnStart
             xFile.Target = "Durata"
-            xFile.Value = Measure(PortaRs485 - 1).MaxDurata
+            xFile.Value = Measure(Misura - 1).MaxDurata
             xFile.Target = "AcqSpeed"
-            xFile.Value = Measure(PortaRs485 - 1).AcqSpeed
+            xFile.Value = Measure(Misura - 1).AcqSpeed
             xFile.Target = "ResetPositionOnStart"
-            xFile.Value = Measure(PortaRs485 - 1).QuotaInizioOnStart
+            xFile.Value = Measure(Misura - 1).QuotaInizioOnStart
             xFile.Target = "WaitZeroPosition"
-            xFile.Value = Measure(PortaRs485 - 1).AspettaQuotaZero
+            xFile.Value = Measure(Misura - 1).AspettaQuotaZero
             xFile.Target = "ForceAutoOffset"
-            xFile.Value = Measure(PortaRs485 - 1).ForceAutoOffset
+            xFile.Value = Measure(Misura - 1).ForceAutoOffset
             xFile.Target = "EncoderResetMode"
-            xFile.Value = Measure(PortaRs485 - 1).EncoderResetMode
+            xFile.Value = Measure(Misura - 1).EncoderResetMode
             xFile.Target = "TransducerX"
-            xFile.Value = Measure(PortaRs485 - 1).TrasdX
+            xFile.Value = Measure(Misura - 1).TrasdX
             xFile.Target = "TransReverseX"
-            xFile.Value = Measure(PortaRs485 - 1).ReverseX
+            xFile.Value = Measure(Misura - 1).ReverseX
             xFile.Target = "UnitAxisX"
-            xFile.Value = Measure(PortaRs485 - 1).UnitAxisX
+            xFile.Value = Measure(Misura - 1).UnitAxisX
             xFile.Target = "DecimalsAxisX"
-            xFile.Value = Measure(PortaRs485 - 1).DecimalsAxisX
+            xFile.Value = Measure(Misura - 1).DecimalsAxisX
             xFile.Target = "TransducerY"
-            xFile.Value = Measure(PortaRs485 - 1).TrasdY
+            xFile.Value = Measure(Misura - 1).TrasdY
             xFile.Target = "TransReverseY"
-            xFile.Value = Measure(PortaRs485 - 1).ReverseY
+            xFile.Value = Measure(Misura - 1).ReverseY
             xFile.Target = "UnitAxisY"
-            xFile.Value = Measure(PortaRs485 - 1).UnitAxisY
+            xFile.Value = Measure(Misura - 1).UnitAxisY
             xFile.Target = "DecimalsAxisY"
-            xFile.Value = Measure(PortaRs485 - 1).DecimalsAxisY
+            xFile.Value = Measure(Misura - 1).DecimalsAxisY
             xFile.Target = "AbsoluteMaxValueADC"
-            xFile.Value = Measure(PortaRs485 - 1).ForzaMassima
+            xFile.Value = Measure(Misura - 1).ForzaMassima
             xFile.Target = "CoeffA"
-            xFile.Value = Measure(PortaRs485 - 1).CoeffA
+            xFile.Value = Measure(Misura - 1).CoeffA
             xFile.Target = "ReverseZeroPosition"
-            xFile.Value = Measure(PortaRs485 - 1).ReverseZeroPosition
+            xFile.Value = Measure(Misura - 1).ReverseZeroPosition
             xFile.Target = "PresetValue"
-            xFile.Value = Measure(PortaRs485 - 1).PresetPositionTrasducer
+            xFile.Value = Measure(Misura - 1).PresetPositionTrasducer
             xFile.Target = "NameAxisY"
-            xFile.Value = Measure(PortaRs485 - 1).NomeValore
+            xFile.Value = Measure(Misura - 1).NomeValore
 
             ' A port is saved only when SignalValid accepts the signal for this instrument and
             ' measure type. The key names come from SignalNameForFile.
             For Each Signal In [Enum].GetValues(GetType(ZENRATIA.Signals))
-                If ZENRATIA.SignalValid(Me.InstrumentType, Measure(PortaRs485 - 1).Type, Signal) Then
+                If ZENRATIA.SignalValid(Me.InstrumentType, Measure(Misura - 1).Type, Signal) Then
                     xFile.Target = MeasureConstants.SignalNameForFile(Signal)
-                    xFile.Value = Measure(PortaRs485 - 1)(Signal)
+                    xFile.Value = Measure(Misura - 1)(Signal)
                 End If
             Next
         Next
