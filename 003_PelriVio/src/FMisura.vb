@@ -158,7 +158,7 @@ Public Class FMisura
 
                         LVI.Name = Sig.ToString
                         LVI.Text = SignalName(Sig)
-                        LVI.SubItems.Add("Input " & CType(Port, String))
+                        LVI.SubItems.Add("Input " & Port)
                         lstSegnali.Items.Add(LVI)
 
                     End If
@@ -167,7 +167,7 @@ Public Class FMisura
 
                         LVI.Name = Sig.ToString
                         LVI.Text = SignalName(Sig)
-                        LVI.SubItems.Add("Output " & CType(Port, String))
+                        LVI.SubItems.Add("Output " & Port)
                         lstSegnali.Items.Add(LVI)
 
                     End If

@@ -77,7 +77,6 @@ Public Class TRO1protocol
     End Function
 
     Public Function ResetDevice() As Boolean
-        Dim myret As Boolean
         Dim Buff(2) As Byte
         Buff(0) = 2
         Buff(1) = 13
@@ -92,8 +91,7 @@ Public Class TRO1protocol
         Dim myt As Date = Now.AddSeconds(4)
         Do Until Now > myt
         Loop
-        myret = True
-        Return myret
+        Return True
     End Function
 
     Private Function ResetComm() As Boolean

@@ -1475,7 +1475,7 @@ Public Class ZENRATIA
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
         If InviaRicevi() Then
-            Dato = CByte(buffRX(1))
+            Dato = buffRX(1)
             Return buffRX(0) = 1
         End If
         Return False
@@ -1676,7 +1676,7 @@ Public Class ZENRATIA
             If buffRX(0) <> 18 Then ok = False
             If Not ok Then Exit For
             For NumByteToRead = 1 To 18
-                Buffer((NumByteToRead) + StartFrom - 1 + (i - 1) * 18) = CByte(buffRX(NumByteToRead))
+                Buffer((NumByteToRead) + StartFrom - 1 + (i - 1) * 18) = buffRX(NumByteToRead)
             Next
         Next
 
@@ -1699,7 +1699,7 @@ Public Class ZENRATIA
                 If buffRX(0) <> NumByteToRead Then ok = False
                 If ok Then
                     For i = 1 To NumByteToRead
-                        Buffer((i) + StartFrom - 1 + DataLen * 18) = CByte(buffRX(i))
+                        Buffer((i) + StartFrom - 1 + DataLen * 18) = buffRX(i)
                     Next
                 End If
             End If
@@ -1718,7 +1718,7 @@ Public Class ZENRATIA
         buffTX(4) = AddressBytes(2)
         buffTX(5) = 1
         If InviaRicevi() Then
-            Dato = CByte(buffRX(1))
+            Dato = buffRX(1)
             Return buffRX(0) = 1
         Else
             Return False
@@ -1864,7 +1864,7 @@ Public Class ZENRATIA
         buffTX(4) = AddressBytes(2)
         buffTX(5) = 1
         If InviaRicevi() Then
-            Dato = CByte(buffRX(1))
+            Dato = buffRX(1)
             Return buffRX(0) = 1
         Else
             Return False
@@ -1911,7 +1911,7 @@ Public Class ZENRATIA
             For NumByteToRead = 1 To 18
                 ' The destination is filled from index 1, not 0. Callers must size Buffer to
                 ' numByte + 1 and read it one-based, as ReadStringa does.
-                Buffer((NumByteToRead) + (i - 1) * 18) = CByte(buffRX(NumByteToRead))
+                Buffer((NumByteToRead) + (i - 1) * 18) = buffRX(NumByteToRead)
             Next
         Next
 
@@ -1933,7 +1933,7 @@ Public Class ZENRATIA
                 If buffRX(0) <> NumByteToRead Then ok = False
                 If ok Then
                     For i = 1 To NumByteToRead
-                        Buffer((i) + DataLen * 18) = CByte(buffRX(i))
+                        Buffer((i) + DataLen * 18) = buffRX(i)
                     Next
                 End If
             End If

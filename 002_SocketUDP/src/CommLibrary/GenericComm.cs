@@ -100,8 +100,8 @@ namespace CommLibrary
             switch (TipoComm)
             {
                 case tipoporta.tipoRS: return (byte)Comm1.ReadByte();
-                case tipoporta.tipoUSB: return (byte)USB.ReadByte();
-                case tipoporta.tipoETH: return (byte)Socket1.ReadByte();
+                case tipoporta.tipoUSB: return USB.ReadByte();
+                case tipoporta.tipoETH: return Socket1.ReadByte();
                 default: throw new Exception("ReadByte in CommLib Exception");
             }
         }
