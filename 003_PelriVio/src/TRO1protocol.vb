@@ -79,7 +79,7 @@ Public Class TRO1protocol
     Public Function ResetDevice() As Boolean
         Dim Buff(2) As Byte
         Buff(0) = 2
-        Buff(1) = 13
+        Buff(1) = troCOMMANDS.cmd13
         ' Plain byte sum, here 2 + 13 = 15; no reply is read.
         Buff(2) = Buff(0) + Buff(1)
         Try

@@ -482,7 +482,7 @@ Public Class ZENRATIA
         If SupportedCommands > 13 Then
             AspettaPerRicezioneInCorso()
             buffTX(0) = 2
-            buffTX(1) = 13
+            buffTX(1) = troCOMMANDS.cmd13
             buffTX(2) = 1
             If InviaDati() Then
                 Est = Now.AddSeconds(1)
@@ -508,7 +508,7 @@ Public Class ZENRATIA
     End Function
     Public Function SetDiagnosticMode(attiva As Boolean) As Boolean
         buffTX(0) = 2
-        buffTX(1) = 20
+        buffTX(1) = troCOMMANDS.cmd20
         ' Sent with InviaDati, so only the send result is returned and no reply is checked.
         buffTX(2) = CType(IIf(attiva, 1, 0), Byte)
 
@@ -1295,7 +1295,7 @@ Public Class ZENRATIA
         End If
 
         buffTX(0) = 3
-        buffTX(1) = 18
+        buffTX(1) = troCOMMANDS.cmd18
         buffTX(2) = CType(Measure, Byte)
         buffTX(3) = 0
 
@@ -1470,7 +1470,7 @@ Public Class ZENRATIA
 
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
         buffTX(0) = 4
-        buffTX(1) = 24
+        buffTX(1) = troCOMMANDS.cmd24
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1553,7 +1553,7 @@ Public Class ZENRATIA
             If ok Then
                 AspettaPerRicezioneInCorso()
                 buffTX(0) = 4
-                buffTX(1) = 34
+                buffTX(1) = troCOMMANDS.cmd34
                 buffTX(2) = CByte((Addr And &HFF&))
                 buffTX(3) = CByte(Int((Addr And &HFF00&) / 256))
                 buffTX(4) = CByte(Int((Addr And &HFF0000) / 65536))
@@ -1580,7 +1580,7 @@ Public Class ZENRATIA
             If ok Then
                 AspettaPerRicezioneInCorso()
                 buffTX(0) = 4
-                buffTX(1) = 26
+                buffTX(1) = troCOMMANDS.cmd26
                 buffTX(2) = CByte((WriteAddress And &HFFUL))
                 buffTX(3) = CByte(Int((WriteAddress And &HFF00UL) / 256))
                 buffTX(4) = CByte(Int((WriteAddress And &HFF0000UL) / 65536))
@@ -1598,7 +1598,7 @@ Public Class ZENRATIA
                 ' the next call.
                 WriteBufferEmpty = True
                 buffTX(0) = 12
-                buffTX(1) = 26
+                buffTX(1) = troCOMMANDS.cmd26
                 buffTX(2) = CByte((WriteAddress And &HFFUL))
                 buffTX(3) = CByte(Int((WriteAddress And &HFF00UL) / 256))
                 buffTX(4) = CByte(Int((WriteAddress And &HFF0000UL) / 65536))
@@ -1632,7 +1632,7 @@ Public Class ZENRATIA
         If ok Then
             AspettaPerRicezioneInCorso()
             buffTX(0) = 4
-            buffTX(1) = 25
+            buffTX(1) = troCOMMANDS.cmd25
             buffTX(2) = CByte(((Addr) And &HFF&))
             buffTX(3) = CByte((Int(((Addr) And &HFF00&) / 256)))
             buffTX(4) = CByte((Int(((Addr) And &HFF0000) / 65536)))
@@ -1666,7 +1666,7 @@ Public Class ZENRATIA
             AspettaPerRicezioneInCorso()
             AddressBytes = BitConverter.GetBytes(CLng(Addr) + (i - 1) * 18)
             buffTX(0) = 5
-            buffTX(1) = 15
+            buffTX(1) = troCOMMANDS.cmd15
             buffTX(2) = AddressBytes(0)
             buffTX(3) = AddressBytes(1)
             buffTX(4) = AddressBytes(2)
@@ -1690,7 +1690,7 @@ Public Class ZENRATIA
                 ' remainder starts at Addr itself.
                 AddressBytes = BitConverter.GetBytes(CLng(Addr) + (i - 1) * 18)
                 buffTX(0) = 5
-                buffTX(1) = 15
+                buffTX(1) = troCOMMANDS.cmd15
                 buffTX(2) = AddressBytes(0)
                 buffTX(3) = AddressBytes(1)
                 buffTX(4) = AddressBytes(2)
@@ -1712,7 +1712,7 @@ Public Class ZENRATIA
         AspettaPerRicezioneInCorso()
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
         buffTX(0) = 5
-        buffTX(1) = 15
+        buffTX(1) = troCOMMANDS.cmd15
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1742,7 +1742,7 @@ Public Class ZENRATIA
             Add = Addr + (i - 1) * 18
             AddressBytes = BitConverter.GetBytes(Add)
             buffTX(0) = 23
-            buffTX(1) = 14
+            buffTX(1) = troCOMMANDS.cmd14
             buffTX(2) = AddressBytes(0)
             buffTX(3) = AddressBytes(1)
             buffTX(4) = AddressBytes(2)
@@ -1760,7 +1760,7 @@ Public Class ZENRATIA
                 AspettaPerRicezioneInCorso()
                 Add = Addr + (DataLen * 18)
                 buffTX(0) = CByte(5 + NumByteToWrite)
-                buffTX(1) = 14
+                buffTX(1) = troCOMMANDS.cmd14
                 buffTX(2) = CByte(Add And &HFF&)
                 buffTX(3) = CByte(Int((Add And &HFF00&) / 256))
                 buffTX(4) = CByte(Int((Add And &HFF0000) / 65536))
@@ -1782,7 +1782,7 @@ Public Class ZENRATIA
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
 
         buffTX(0) = 6
-        buffTX(1) = 14
+        buffTX(1) = troCOMMANDS.cmd14
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1803,7 +1803,7 @@ Public Class ZENRATIA
         AspettaPerRicezioneInCorso()
 
         buffTX(0) = 2
-        buffTX(1) = 34
+        buffTX(1) = troCOMMANDS.cmd34
         ' Command 34 starts the access: 3 for a read, 5 for a write of the exchange buffer.
         buffTX(2) = CByte(Comando)
         Dim ok = InviaRicevi()
@@ -1816,7 +1816,7 @@ Public Class ZENRATIA
                 While True
                     AspettaPerRicezioneInCorso()
                     buffTX(0) = 2
-                    buffTX(1) = 34
+                    buffTX(1) = troCOMMANDS.cmd34
                     buffTX(2) = 0
                     ok = InviaRicevi()
                     If ok Then ok = buffRX(0) = 1
@@ -1858,7 +1858,7 @@ Public Class ZENRATIA
 
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
         buffTX(0) = 5
-        buffTX(1) = 15
+        buffTX(1) = troCOMMANDS.cmd15
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1875,7 +1875,7 @@ Public Class ZENRATIA
 
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
         buffTX(0) = 5
-        buffTX(1) = 15
+        buffTX(1) = troCOMMANDS.cmd15
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1900,7 +1900,7 @@ Public Class ZENRATIA
             Add = CLng(Addr) + (i - 1) * 18
             AddressBytes = BitConverter.GetBytes(Add)
             buffTX(0) = 5
-            buffTX(1) = 15
+            buffTX(1) = troCOMMANDS.cmd15
             buffTX(2) = AddressBytes(0)
             buffTX(3) = AddressBytes(1)
             buffTX(4) = AddressBytes(2)
@@ -1924,7 +1924,7 @@ Public Class ZENRATIA
                 Add = CLng(Addr) + (i - 1) * 18
                 AddressBytes = BitConverter.GetBytes(Add)
                 buffTX(0) = 5
-                buffTX(1) = 15
+                buffTX(1) = troCOMMANDS.cmd15
                 buffTX(2) = AddressBytes(0)
                 buffTX(3) = AddressBytes(1)
                 buffTX(4) = AddressBytes(2)
@@ -1951,7 +1951,7 @@ Public Class ZENRATIA
         AddressBytes = BitConverter.GetBytes(Addr)
         Testo = ""
         buffTX(0) = 5
-        buffTX(1) = 15
+        buffTX(1) = troCOMMANDS.cmd15
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
@@ -1994,7 +1994,7 @@ Public Class ZENRATIA
 
         Dim AddressBytes() As Byte = BitConverter.GetBytes(Addr)
         buffTX(0) = 6
-        buffTX(1) = 14
+        buffTX(1) = troCOMMANDS.cmd14
         buffTX(2) = AddressBytes(0)
         buffTX(3) = AddressBytes(1)
         buffTX(4) = AddressBytes(2)
