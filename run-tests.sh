@@ -12,9 +12,9 @@ trap 'kill $stand 2>/dev/null; rm -f "$INSTRUMENT_FLASH_DUMP"' EXIT
 sleep 1
 runner=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 xvfb-run -a mono "$runner" \
-  001_CommLibrary2/tests/bin/Debug/net48/CommLibrary2.Tests.dll \
-  002_SocketUDP/tests/bin/Debug/net48/CommLibrary.Tests.dll \
-  003_PelriVio/tests/bin/Debug/net48/PelriVio.Tests.dll -parallel none -xml test-results.xml
+  CommLibrary2/tests/bin/Debug/net48/CommLibrary2.Tests.dll \
+  CommLibrary/tests/bin/Debug/net48/CommLibrary.Tests.dll \
+  PelriVio/tests/bin/Debug/net48/PelriVio.Tests.dll -parallel none -xml test-results.xml
 status=$?
 count() { grep -o "<assembly [^>]* $1=\"[0-9]*\"" test-results.xml | grep -o "$1=\"[0-9]*" | grep -o '[0-9]*$' | awk '{s+=$1} END {print s+0}'; }
 passed=$(count passed)

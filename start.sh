@@ -11,7 +11,7 @@ mono stubs/Instrument/bin/Debug/net48/Instrument.exe > instrument.log 2>&1 &
 stand=$!
 trap 'kill $stand 2>/dev/null' EXIT
 if [ -n "${DISPLAY:-}" ]; then
-  mono 003_PelriVio/src/bin/Debug/net48/PelriVio.exe
+  mono PelriVio/src/bin/Debug/net48/PelriVio.exe
 else
-  xvfb-run -a mono 003_PelriVio/src/bin/Debug/net48/PelriVio.exe
+  xvfb-run -a mono PelriVio/src/bin/Debug/net48/PelriVio.exe
 fi
